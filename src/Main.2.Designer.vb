@@ -1,0 +1,50 @@
+Partial Class Main
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripFileOpen As System.Windows.Forms.ToolStripButton
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveAsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AboutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenFileDialogP3d As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents ListBoxLods As System.Windows.Forms.ListBox
+    Friend WithEvents ListBoxTextures As System.Windows.Forms.ListBox
+    Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents ToolStripFileSave As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripLockU As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripLockV As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSelectVertex As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSelectFace As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSelectObject As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripUsePin As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ViewToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ZoomInToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ZoomOutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ZoomAllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SelectVerticeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SelectFacesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SelectObjectsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMirrorU As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripMirrorV As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents MirrorUToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MirrorVToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UndoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RedoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripUndo As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripRedo As System.Windows.Forms.ToolStripButton
+    Friend WithEvents SaveFileDialogP3d As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents ToolStripStatusSaved As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolStripSnapToPin As System.Windows.Forms.ToolStripButton
+End Class

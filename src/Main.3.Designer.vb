@@ -1,0 +1,57 @@
+Partial Class Main
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SetPinToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UsePinToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LockUToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LockVToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SnapToPinToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PanelPinProperties As System.Windows.Forms.Panel
+    Friend WithEvents LabelPinV As System.Windows.Forms.Label
+    Friend WithEvents LabelPinU As System.Windows.Forms.Label
+    Friend WithEvents NumericUpDownPinV As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NumericUpDownPinU As System.Windows.Forms.NumericUpDown
+    Friend WithEvents LabelPinProperties As System.Windows.Forms.Label
+    Friend WithEvents ButtonPinColor As System.Windows.Forms.Button
+    Friend WithEvents ColorDialog1 As System.Windows.Forms.ColorDialog
+    Friend WithEvents ToolStrip2 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripPinProperties As System.Windows.Forms.ToolStripButton
+    Friend WithEvents WindowToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PinPropertiesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LabelStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ButtonPartialSelectedVerticeColor As System.Windows.Forms.Button
+    Friend WithEvents ButtonSelectedVerticeColor As System.Windows.Forms.Button
+    Friend WithEvents ButtonVerticeColor As System.Windows.Forms.Button
+    Friend WithEvents LabelPartialSelectedVertice As System.Windows.Forms.Label
+    Friend WithEvents LabelSelectedVertice As System.Windows.Forms.Label
+    Friend WithEvents LabelVertice As System.Windows.Forms.Label
+    Friend WithEvents NumericUpDownSelectedFaceTransparency As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NumericUpDownFaceTransparency As System.Windows.Forms.NumericUpDown
+    Friend WithEvents PanelSelectedFaceColor As System.Windows.Forms.Panel
+    Friend WithEvents PanelFaceColor As System.Windows.Forms.Panel
+    Friend WithEvents LabelSFaceTransparency As System.Windows.Forms.Label
+    Friend WithEvents LabelFaceTransparency As System.Windows.Forms.Label
+    Friend WithEvents LabelTransparency As System.Windows.Forms.Label
+    Friend WithEvents PanelColours As System.Windows.Forms.Panel
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents ColoursToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripColours As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ButtonBackgroundVerticeColor As System.Windows.Forms.Button
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents PanelBackgroundLodColour As System.Windows.Forms.Panel
+    Friend WithEvents NumericUpDownBackgroundLodTransparency As System.Windows.Forms.NumericUpDown
+    Friend WithEvents MoveUVToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RotateUVToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RescaleUVToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMoveUV As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripRotateUV As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripRescaleUV As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PanelMoveUV As System.Windows.Forms.Panel
+    Friend WithEvents PanelRotateUV As System.Windows.Forms.Panel
+    Friend WithEvents PanelRescaleUV As System.Windows.Forms.Panel
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents NumericUpDownMoveU As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+End Class

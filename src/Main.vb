@@ -1,0 +1,156 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Public Class Main
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        ' The check is needed because components stays Nothing when the designer adds no
+        ' container-owned components. Managed cleanup runs only on an explicit Dispose, never from
+        ' the finalizer path.
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        ' The base call sits outside the If so it runs on both the disposing and the finalizer
+        ' path. Moving it inside would skip the base cleanup on finalization.
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents NumericUpDownMoveV As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NumericUpDownAngle As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents NumericUpDownRescaleU As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents NumericUpDownRescaleV As System.Windows.Forms.NumericUpDown
+    Friend WithEvents CheckBoxKeepProportions As System.Windows.Forms.CheckBox
+    Friend WithEvents ToolStripRotateLeft As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripRotateRight As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ExportMapToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportSelectionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveMapDialog As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents NumericUpDownTextureTransparency As System.Windows.Forms.NumericUpDown
+    Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripPreview As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PreviewToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SetTextureDirectoryToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FolderBrowserDialog1 As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents SetBackgroundLodToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+
+    Private model As p3d
+    Private modelFileName As String
+    Private selectedLod As P3dLod
+    Private selectedMap As P3dLodMap
+    ''' <summary>
+    ''' Integer defaults to 0, so this index is 0 until it is assigned.
+    ''' </summary>
+    Private bgLodIndex As Integer 'index of the p3d lod that is drawn in the background. Only one lod is selectable at a time
+    Private Dir As String 'directory of model
+    ''' <summary>
+    ''' Boolean defaults to False, so a newly constructed form counts as unsaved until code sets
+    ''' this.
+    ''' </summary>
+    Private Saved As Boolean
+    Private maps As ModelTextures 'simple list of textures in the model
+    Private SelectedVertice As VerticeList 'indexes of selected vertices/faces/objects
+    Private History As HistoryList 'contains user's selections and transforms
+    Private ColoursVisible As Boolean
+    Private PinPropertiesVisible As Boolean
+    Private MoveUVVisible As Boolean
+    ''' <summary>
+    ''' Single keeps about seven significant digits, so many small moves added together here can
+    ''' drift slightly from the exact sum.
+    ''' </summary>
+    Private MoveU As Single 'amount to move and amount already moved
+    Private MoveV As Single
+    Private RotateUVVisible As Boolean
+    ''' <summary>
+    ''' Being Integer, this holds whole amounts only, and a fractional rotation cannot be stored
+    ''' here.
+    ''' </summary>
+    Private Angle As Integer 'amount to rotate, and already rotated. Angle can be negative to rotate anticlockwise
+    Private RescaleUVVisible As Boolean
+    ''' <summary>
+    ''' Double defaults to 0, not 100, so this must be set before it is read as a percentage. For
+    ''' example, 150 gives a factor of 1.5 and 50 gives a factor of 0.5.
+    ''' </summary>
+    Private ScaleU As Double 'amount to rescale, and already rescaled. scale is % multiplier. 100 = 100% = no change
+    Private ScaleV As Double
+    Private bKeepProportions As Boolean 'keep proportions and adjust both scaleU and ScaleV
+    Private bShowPreview As Boolean 'show texture preview radar
+    Private BlockSelection As Boolean 'stop updating selection when set here should be temporary
+    ''' <summary>
+    ''' Boolean defaults to False, which already gives the not-started state without an initialiser.
+    ''' </summary>
+    Private startup As Boolean 'False  = drawing has not started yet
+    ''' <summary>
+    ''' Integer defaults to 0, which is none of the three modes, so this holds no valid mode until
+    ''' one is assigned.
+    ''' </summary>
+    Private SelectMode As Integer '1=vertice, 2=face, 3=object. if double-click, select all connected
+    ''' <summary>
+    ''' PointF defaults to (0, 0), so the pin sits at the origin until a click sets it.
+    ''' </summary>
+    Private Pin As PointF 'first click sets a pin that the next click marks the end and transforms occur relative to that point
+    Private UsePin As Boolean
+    Private SetPin As Boolean
+    Private LockU As Boolean
+    Private LockV As Boolean
+    'render vars
+    Public ScaleRender As Single 'zoom amount
+    Public Xrender As Integer 'Center of the picture in the fplevel (panel), To zoom is necessary to center with this, to left click's points not move when zooming
+    Public Yrender As Integer 'Center ot the picture in the fpLevel(panel), the same that with Xrender
+    Public render As Graphics 'calculate the centers of our fpLevel (panel)
+    Public Spt As Point
+    ''' <summary>
+    ''' This Public flag pairs with the Private rectangle on the next line. Code outside the class
+    ''' can switch rectangle selection on or off but cannot read its bounds.
+    ''' </summary>
+    Public Srect As Boolean 'determine if the rectangle selection is on or off
+    Private Srectangle As Rectangle
+    ''' <summary>
+    ''' Prect pairs with the Private Prectangle in the same way as Srect and Srectangle.
+    ''' </summary>
+    Public Prect As Boolean
+    Private Prectangle As Rectangle
+    Public W As Integer 'the length of the dotted rectangle
+    Public H As Integer 'the height of the dotted rectangle
+    ''' <summary>
+    ''' Brushes and pens hold GDI+ resources and are not part of components, so the Dispose above
+    ''' does not release them.
+    ''' </summary>
+    Public FaceBrush As SolidBrush
+    Public FacePen As Pen
+    Public SFaceBrush As SolidBrush
+    Public SFacePen As Pen
+    Public SFacePen2 As Pen
+    Public FFacePen As Pen
+    Public PinPen As Pen
+    Public TextureTransparency As Integer
+    Private bDoNotShowRotate As Boolean 'Previous operation was a Rotate 90, so keep it vertical
+    Private AngleStart As Integer
+    ''' <summary>
+    ''' Both fields are declared on one line and share the Integer type.
+    ''' </summary>
+    Private mouseX, mouseY As Integer
+    ''' <summary>
+    ''' Declared Integer rather than Boolean despite the b prefix, because it holds three states.
+    ''' </summary>
+    Private bMouseMove As Integer '0=entering, 1=up, 2=down
+    Private bSelectionMoved As Boolean 'Did user move the vertices?
+    Private bSelectionRotated As Boolean 'Did user rotate the vertices?
+    Private bSelectionRescaled As Boolean 'Did user rescale the vertices?
+    Private ptClick As Point
+    ''' <summary>
+    ''' Both totals are Single and start at 0 by default.
+    ''' </summary>
+    Private TotalMoveX, TotalMoveY As Single
+    Private CtrlKeys As Integer
+End Class
