@@ -312,6 +312,14 @@ Partial Public Class Main
         End If
     End Sub
 
+    Private Sub DrawPin()
+        ' The pin is a small cross in a circle at its place on the map.
+        Dim x As Single = Pin.X * W, y As Single = Pin.Y * H
+        render.DrawEllipse(PinPen, x - 5, y - 5, 10, 10)
+        render.DrawLine(PinPen, x - 8, y, x + 8, y)
+        render.DrawLine(PinPen, x, y - 8, x, y + 8)
+    End Sub
+
     Private Sub DrawRotate()
         Dim rotCentre As New Drawing.Point
         If bSelectionRotated And (bDoNotShowRotate = False) Then

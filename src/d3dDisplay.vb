@@ -361,7 +361,7 @@ Partial Public Class d3dDisplay
         m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MaxAnisotropy, 50)
         m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MagFilter, 5)
 
-        Select Case Rsettings.FillMode
+        Select Case CInt(Rsettings.FillMode)
             Case 0
                 m_Device.RenderState.FillMode = Direct3D.FillMode.WireFrame
             Case 1
@@ -455,6 +455,23 @@ Partial Public Class d3dDisplay
 
     End Sub
 
+
+    Private Sub SetupMaterial()
+        m_Material = New Direct3D.Material
+        m_Material.Diffuse = Color.White
+        m_Material.Ambient = Color.White
+    End Sub
+
+    ''' <summary>
+    ''' Writes the triangle v1, v2, v3 (positions, normals, UVs in X and Y) at counter and
+    ''' moves counter on by three.
+    ''' </summary>
+    Private Sub addTriangle(ByVal vertices() As CustomVertex.PositionNormalTextured, ByRef counter As Integer, ByVal v1() As Tcoords, ByVal v2() As Tcoords, ByVal v3() As Tcoords)
+        For j As Integer = 0 To 2
+            vertices(counter) = New CustomVertex.PositionNormalTextured(v1(j).X, v1(j).Y, v1(j).Z, v2(j).X, v2(j).Y, v2(j).Z, v3(j).X, v3(j).Y)
+            counter += 1
+        Next
+    End Sub
 
     Private Sub SetupLights()
 

@@ -286,6 +286,40 @@ Partial Public Class p3dRender
         End If
     End Sub
 
+    ''' <summary>
+    ''' One vertex buffer per texture and idHS slot, at index 4 * texture + idHS, filled from the
+    ''' polygon vertices so that moved UVs show on the next load.
+    ''' </summary>
+    Private Sub D3D_LoadVertice()
+        If Not D3D_Vertice Is Nothing Then
+            For Each vb As VertexBuffer In D3D_Vertice
+                If Not vb Is Nothing Then vb.Dispose()
+            Next
+        End If
+        ReDim D3D_Vertice(4 * p3d_Vertice.Length - 1)
+        ReDim D3D_VerticeCount(4 * p3d_Vertice.Length - 1)
+        For iTexture As Integer = 0 To p3d_Vertice.Length - 1
+            For idHS As Integer = 0 To 3
+                Dim list() As p3dRenderVertex = p3d_Vertice(iTexture)(idHS)
+                If Not list Is Nothing Then
+                    Dim vb As New VertexBuffer(GetType(CustomVertex.PositionNormalTextured), list.Length, D3D_Device, Usage.None, CustomVertex.PositionNormalTextured.Format, Pool.Default)
+                    Dim verts() As CustomVertex.PositionNormalTextured = vb.Lock(0, LockFlags.None)
+                    For i As Integer = 0 To list.Length - 1
+                        verts(i) = list(i).UV.GetCustomVertex
+                    Next
+                    vb.Unlock()
+                    D3D_Vertice(4 * iTexture + idHS) = vb
+                    D3D_VerticeCount(4 * iTexture + idHS) = list.Length
+                End If
+            Next
+        Next
+    End Sub
+    Private Sub D3D_InitMaterial()
+        D3D_Material = New Material
+        D3D_Material.Diffuse = Color.White
+        D3D_Material.Ambient = Color.White
+    End Sub
+
     Public Function D3D_RenderLoaded() As Boolean
         Return Not D3D_Device Is Nothing
     End Function

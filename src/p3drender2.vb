@@ -233,6 +233,11 @@ Partial Public Class p3dRender2
             m_Device.Transform.View = mtx
         End With
     End Sub
+    Private Sub InitMaterial()
+        m_Material = New Direct3D.Material
+        m_Material.Diffuse = Color.White
+        m_Material.Ambient = Color.White
+    End Sub
     Private Sub InitLights()
         m_Device.Lights(0).Type = Direct3D.LightType.Directional
         m_Device.Lights(0).Diffuse = Color.White
