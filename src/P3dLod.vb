@@ -39,7 +39,8 @@ Public Class P3dLod
 
     ''' <summary>
     ''' Reads fields in file order and expects a new P3dLod, since the texture lists are appended
-    ''' to, not reset. Any failure shows a message box and leaves the object partly filled.
+    ''' to, not reset. Any failure shows a message box and is thrown on, so p3d.readFromFile refuses
+    ''' the file instead of reading the next lods from a broken place.
     ''' </summary>
     Public Sub ReadFromFile(ByRef P3dReader As System.IO.BinaryReader, ByRef p3d As p3d)
         Try
@@ -249,6 +250,7 @@ Public Class P3dLod
             LoadMapObjects()
         Catch ex As Exception
             MsgBox("Error P3dlod.ReadFromFile: " & ex.Message, MsgBoxStyle.Critical, "Error...")
+            Throw
         End Try
     End Sub
 
