@@ -226,6 +226,7 @@ Public Class rtm
         ComponentNameList(ComponentCount - 1) = Name
         ComponentList(ComponentCount - 1) = BConv.StringTozstr32(Name)
 
+        rtmFrameMove.Init()
         rtmFrameMove.Component = ComponentList(ComponentCount - 1)
         rtmFrameMove.ComponentName = ComponentNameList(ComponentCount - 1)
         rtmFrameMove.SetNull()
@@ -362,7 +363,7 @@ Public Class rtm
             Frames(i - 1).SetFrame(Frames(i))
         Next
         FrameCount -= 1
-        ReDim Preserve Frames(FrameCount)
+        ReDim Preserve Frames(FrameCount - 1)
 
         Dim ScaleFactor, FrameDuration As Single
 

@@ -201,6 +201,8 @@ Public Class rtmFrame
       ' copies into this frame the component transform from the copied frame
       Dim ParentMT As New matrix3d
       Dim CopiedParentMT As New matrix3d
+      ParentMT.Init()
+      CopiedParentMT.Init()
       Dim ComponentMt As New matrix3d
       Dim CopiedComponentMt As New matrix3d
       Dim nodelink As New LinkNode
@@ -408,6 +410,8 @@ Public Class rtmFrame
       Dim RotOffset As Tcoords
       Dim ParentMat1 As New matrix3d
       Dim ParentMat2 As New matrix3d
+      ParentMat1.Init()
+      ParentMat2.Init()
       SRT1 = New Tcoords
       SRT2 = New Tcoords
       RotOffset = New Tcoords
