@@ -48,7 +48,9 @@ Public Class P3dTexture
             Me.Load(p, Checkers)
 
         ElseIf strExt = ".jpg" OrElse strExt = ".jpeg" Then
-            Me.bmp = Bitmap.FromFile(filename)
+            ' Read through a stream: under Mono, FromFile does not map the backslashes of texture
+            ' names.
+            Me.bmp = Bitmap.FromStream(System.IO.File.OpenRead(filename))
             If Checkers = True Then
                 GenerateChecker()
             End If
