@@ -199,7 +199,7 @@ Public Class PaaMipmap
                         colVal(3) = Color.FromArgb(255, CType(1 / 3 * r0 + 2 / 3 * r1, Integer), CType(1 / 3 * g0 + 2 / 3 * g1, Integer), CType(1 / 3 * b0 + 2 / 3 * b1, Integer))
                     Else
                         colVal(2) = Color.FromArgb(255, CType(0.5 * r0 + 0.5 * r1, Integer), CType(0.5 * g0 + 0.5 * g1, Integer), CType(0.5 * b0 + 0.5 * b1, Integer))
-                        colVal(3) = Color.Transparent
+                        colVal(3) = Color.FromArgb(0, 0, 0, 0)
                     End If
                     c = 0
                     bits = 0
