@@ -187,6 +187,7 @@ Public Class Preview
 
     Private Sub Preview_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Main.CallShowPreview()
+        e.Cancel = True
     End Sub
 
 #Region "render Event"
