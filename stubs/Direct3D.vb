@@ -9,15 +9,14 @@ Namespace Microsoft.DirectX.Direct3D
     Public Enum MultiSampleType
         None
     End Enum
+    ' Numbered as in Direct3D, as d3dDisplay.Render reads FillMode as a number.
     Public Enum FillMode
-        Point
-        WireFrame
-        Solid
+        Point = 1
+        WireFrame = 2
+        Solid = 3
     End Enum
     Public Enum LightType
-        Point
-        Spot
-        Directional
+        Directional = 3
     End Enum
     <Flags()> Public Enum ClearFlags
         Target = 1
@@ -30,10 +29,7 @@ Namespace Microsoft.DirectX.Direct3D
         MaxAnisotropy
     End Enum
     Public Enum TextureFilter
-        None
-        Point
-        Linear
-        Anisotropic
+        Anisotropic = 3
     End Enum
     Public Enum Filter
         None
@@ -43,9 +39,7 @@ Namespace Microsoft.DirectX.Direct3D
         InvSourceAlpha
     End Enum
     Public Enum Cull
-        None
-        Clockwise
-        CounterClockwise
+        CounterClockwise = 3
     End Enum
     Public Enum PrimitiveType
         TriangleList
@@ -53,7 +47,6 @@ Namespace Microsoft.DirectX.Direct3D
     Public Enum SwapEffect
         Discard
         Flip
-        Copy
     End Enum
     Public Enum DepthFormat
         D16
@@ -95,9 +88,6 @@ Namespace Microsoft.DirectX.Direct3D
     Public Structure Material
         Public Diffuse As Color
         Public Ambient As Color
-        Public Specular As Color
-        Public Emissive As Color
-        Public SpecularSharpness As Single
     End Structure
 
     Public Class Light
@@ -132,7 +122,6 @@ Namespace Microsoft.DirectX.Direct3D
     End Class
 
     Public Class Transforms
-        Public World As Matrix = Matrix.Identity
         Public View As Matrix = Matrix.Identity
         Public Projection As Matrix = Matrix.Identity
     End Class
@@ -177,9 +166,6 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
         Public Sub SetSamplerState(ByVal stage As Integer, ByVal state As SamplerStageStates, ByVal value As Integer)
             samplerStates(state) = value
-        End Sub
-        Public Sub SetSamplerState(ByVal stage As Integer, ByVal state As SamplerStageStates, ByVal value As TextureFilter)
-            SetSamplerState(stage, state, CInt(value))
         End Sub
         Public Sub SetStreamSource(ByVal streamNumber As Integer, ByVal streamData As VertexBuffer, ByVal offsetInBytes As Integer)
         End Sub
