@@ -9,14 +9,13 @@ Namespace Microsoft.DirectX.Direct3D
     Public Enum MultiSampleType
         None
     End Enum
-    ' Numbered as in Direct3D, as d3dDisplay.Render reads FillMode as a number.
     Public Enum FillMode
-        Point = 1
-        WireFrame = 2
-        Solid = 3
+        Point
+        WireFrame
+        Solid
     End Enum
     Public Enum LightType
-        Directional = 3
+        Directional
     End Enum
     <Flags()> Public Enum ClearFlags
         Target = 1
@@ -29,7 +28,7 @@ Namespace Microsoft.DirectX.Direct3D
         MaxAnisotropy
     End Enum
     Public Enum TextureFilter
-        Anisotropic = 3
+        Anisotropic
     End Enum
     Public Enum Filter
         None
@@ -39,7 +38,7 @@ Namespace Microsoft.DirectX.Direct3D
         InvSourceAlpha
     End Enum
     Public Enum Cull
-        CounterClockwise = 3
+        CounterClockwise
     End Enum
     Public Enum PrimitiveType
         TriangleList
