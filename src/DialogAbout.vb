@@ -1,4 +1,8 @@
-' PLACEHOLDER: to be written (issue 3)
 Public Class DialogAbout
-    Inherits System.Windows.Forms.Form
+
+    Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.Close()
+    End Sub
+
 End Class

@@ -297,7 +297,7 @@ Partial Public Class Main
 
 #Region "Form"
 
-    Private Sub Main_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub Main_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
         Dim result As Boolean = CallCloseP3d()
 
@@ -311,7 +311,7 @@ Partial Public Class Main
     End Sub
 
 
-    Private Sub Main_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Main_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 
         ' Restoring the window in Load raises Resize events. The startup flag stops those from
         ' overwriting the stored settings.
@@ -322,7 +322,7 @@ Partial Public Class Main
     End Sub
 
 
-    Private Sub Main_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Main_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ResizeEnd
 
         If Not startup Then
 
@@ -344,7 +344,7 @@ Partial Public Class Main
 #Region "Functions"
 
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.Text = "P3d Unwrap version 1.1.5"
 
@@ -594,14 +594,19 @@ Partial Public Class Main
                     ' The preview stays locked while the model and lists are rebuilt.
                     Me.CallLockRender(True)
 
-                    model = New p3d()
+                    ' The file is read into its own object, so a refused file leaves the open
+                    ' model as it was.
+                    Dim newModel As New p3d()
 
-                    Dim ret As Boolean = model.readFromFile(OpenFileDialogP3d.FileName)
+                    Dim ret As Boolean = newModel.readFromFile(OpenFileDialogP3d.FileName)
 
                     If Not ret Then
                         MsgBox("Error Main.Open: invalid file", vbCritical + vbOKOnly, "Error...")
+                        CallLockRender(False)
                         Exit Sub
                     End If
+
+                    model = newModel
 
                     modelFileName = OpenFileDialogP3d.FileName
 

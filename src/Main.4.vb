@@ -411,6 +411,14 @@ Partial Public Class Main
     Private Sub PictureBox1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseDown
         If KeyPreview Then
             mouseX = e.X : mouseY = e.Y
+            ' In pin placement mode the left click places the pin there, in UV, and ends the mode.
+            If SetPin And e.Button = Windows.Forms.MouseButtons.Left Then
+                Pin.X = (e.X - Xrender) / W : Pin.Y = (e.Y - Yrender) / H
+                SetPin = False
+                CallUpdatePinProperties()
+                PictureBox1.Invalidate()
+                Exit Sub
+            End If
             Select Case e.Button
                 Case Windows.Forms.MouseButtons.Left
                     bMouseMove = 1

@@ -3,7 +3,7 @@ Imports System.Math
 Partial Public Class Main
     Inherits System.Windows.Forms.Form
 
-    Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         ' Every key is ignored until a model file name is set, Ctrl+O included.
         If modelFileName <> "" Then
@@ -158,7 +158,7 @@ Partial Public Class Main
     ''' <summary>
     ''' Recomputed on release so CtrlKeys follows a modifier let go before the next key.
     ''' </summary>
-    Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         If Me.KeyPreview = True Then
             SetCtrlKeys(e.Control, e.Alt, e.Shift)
         End If

@@ -58,9 +58,9 @@ Partial Public Class Main
     ''' this.
     ''' </summary>
     Private Saved As Boolean
-    Private maps As ModelTextures 'simple list of textures in the model
-    Private SelectedVertice As VerticeList 'indexes of selected vertices/faces/objects
-    Private History As HistoryList 'contains user's selections and transforms
+    Private maps As New ModelTextures 'simple list of textures in the model
+    Private SelectedVertice As New VerticeList 'indexes of selected vertices/faces/objects
+    Private History As New HistoryList 'contains user's selections and transforms
     Private ColoursVisible As Boolean
     Private PinPropertiesVisible As Boolean
     Private MoveUVVisible As Boolean
@@ -87,9 +87,10 @@ Partial Public Class Main
     Private bShowPreview As Boolean 'show texture preview radar
     Private BlockSelection As Boolean 'stop updating selection when set here should be temporary
     ''' <summary>
-    ''' Boolean defaults to False, which already gives the not-started state without an initialiser.
+    ''' True until Form1_Load has restored the window, so the Resize events raised while the form
+    ''' is built and restored do not overwrite the stored settings.
     ''' </summary>
-    Private startup As Boolean 'False  = drawing has not started yet
+    Private startup As Boolean = True 'True = the window is not restored yet
     ''' <summary>
     ''' Integer defaults to 0, which is none of the three modes, so this holds no valid mode until
     ''' one is assigned.
@@ -126,13 +127,13 @@ Partial Public Class Main
     ''' Brushes and pens hold GDI+ resources and are not part of components, so the Dispose above
     ''' does not release them.
     ''' </summary>
-    Public FaceBrush As SolidBrush
-    Public FacePen As Pen
-    Public SFaceBrush As SolidBrush
-    Public SFacePen As Pen
-    Public SFacePen2 As Pen
-    Public FFacePen As Pen
-    Public PinPen As Pen
+    Public FaceBrush As New SolidBrush(Color.Black)
+    Public FacePen As New Pen(Color.Black)
+    Public SFaceBrush As New SolidBrush(Color.Black)
+    Public SFacePen As New Pen(Color.Black)
+    Public SFacePen2 As New Pen(Color.Black)
+    Public FFacePen As New Pen(Color.Black)
+    Public PinPen As New Pen(Color.Black)
     Public TextureTransparency As Integer
     Private bDoNotShowRotate As Boolean 'Previous operation was a Rotate 90, so keep it vertical
     Private AngleStart As Integer
