@@ -11,7 +11,9 @@ Partial Public Class Main
 
                 SetCtrlKeys(e.Control, e.Alt, e.Shift)
 
-                Select Case e.KeyValue
+                ' KeyCode, not KeyValue: Mono's KeyValue keeps the modifier bits, so Ctrl+A
+                ' would match no case there.
+                Select Case e.KeyCode
                     Case Keys.Space
                         'Snap to pin: Ctrl + Space
                         If CtrlKeys = 2 Then CallSnapToPin()
