@@ -76,6 +76,8 @@ Partial Public Class Main
             CallRender()
             MoveU = NumericUpDownMoveU.Value
             PictureBox1.Invalidate()
+            ' A change made in the panel is an edit like a drag: unsaved, and one undo step.
+            selectedLod.LoadMapObjects() : Saved = False : CallAddUndo()
         End If
 
     End Sub
@@ -88,6 +90,7 @@ Partial Public Class Main
             CallRender()
             MoveV = NumericUpDownMoveV.Value
             PictureBox1.Invalidate()
+            selectedLod.LoadMapObjects() : Saved = False : CallAddUndo()
         End If
 
     End Sub
@@ -126,6 +129,7 @@ Partial Public Class Main
             CallRender()
             Angle = NumericUpDownAngle.Value
             PictureBox1.Invalidate()
+            selectedLod.LoadMapObjects() : Saved = False : CallAddUndo()
 
         End If
 
@@ -178,6 +182,7 @@ Partial Public Class Main
             If bKeepProportions Then NumericUpDownRescaleV.Value = NumericUpDownRescaleU.Value
 
             PictureBox1.Invalidate()
+            selectedLod.LoadMapObjects() : Saved = False : CallAddUndo()
         End If
 
     End Sub
@@ -195,6 +200,7 @@ Partial Public Class Main
             If bKeepProportions Then NumericUpDownRescaleU.Value = NumericUpDownRescaleV.Value
 
             PictureBox1.Invalidate()
+            selectedLod.LoadMapObjects() : Saved = False : CallAddUndo()
         End If
 
     End Sub
@@ -544,6 +550,8 @@ Partial Public Class Main
                 maps.init(Dir, model)
                 CallReloadRender(True)
                 'on change le dir, on refresh la preview
+                ' The map is repainted with the reloaded texture.
+                PictureBox1.Invalidate()
             End If
 
         End If

@@ -125,15 +125,19 @@ Partial Public Class Main
     End Sub
 
     Private Sub CallRotateRight()
-        Angle = Angle - 90
-        ' Keeps Angle within 0 to 359, e.g. 0 - 90 becomes 270.
+        ' Angle counts clockwise, as in the Rotate UV panel and the rotate drag, so a right turn
+        ' adds 90.
+        Angle = Angle + 90
         If Angle < 0 Then Angle = 360 + Angle
+        ' Keeps Angle within 0 to 359, e.g. 270 + 90 becomes 0.
         If Angle >= 360 Then Angle = Angle - 360
         ' W / H is the drawn aspect of the texture, passed with the pin as the rotation centre.
         SelectedVertice.RotateVertice(-90, CallGetPin, (W / H))
         LabelStatus.Text = "Angle: " & Angle & " °"
         bSelectionRotated = True
         CallUpdateRotateUV()
+        ' The turn is done, so the Rotate UV panel may turn the selection again.
+        bSelectionRotated = False
         selectedLod.LoadMapObjects()
         ' Keeps DrawRotate from drawing the angle wedge for this 90 degree step.
         bDoNotShowRotate = True
@@ -143,14 +147,15 @@ Partial Public Class Main
     End Sub
 
     Private Sub CallRotateLeft()
-        Angle = Angle + 90
-        If Angle < 0 Then Angle = 360 - Angle
-        ' Wraps a full turn back to 0, e.g. 270 + 90 becomes 0.
+        Angle = Angle - 90
+        ' Keeps Angle within 0 to 359, e.g. 0 - 90 becomes 270.
+        If Angle < 0 Then Angle = 360 + Angle
         If Angle >= 360 Then Angle = Angle - 360
         SelectedVertice.RotateVertice(90, CallGetPin, (W / H))
         LabelStatus.Text = "Angle: " & Angle & " °"
         bSelectionRotated = True
         CallUpdateRotateUV()
+        bSelectionRotated = False
         selectedLod.LoadMapObjects()
         bDoNotShowRotate = True
         PictureBox1.Invalidate()
