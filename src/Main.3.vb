@@ -285,10 +285,8 @@ Partial Public Class Main
 
     Private Sub CallRefreshPreview()
 
-        If Preview.model Is Nothing Then
-            'si Model = Nothing alors on est entrain d'ouvrir un fichier
-            CallReloadRender(True)
-        End If
+        ' The model, lod or selection may have changed while the preview was hidden.
+        CallReloadRender(True)
         Preview.InitRender()
 
     End Sub

@@ -213,7 +213,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("""""")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
         Public Property TextureRootDir() As String
             Get
                 Return CType(Me("TextureRootDir"),String)
