@@ -79,7 +79,7 @@ Public Class MainTests
     Private Shared Function OpenTwoLods(Optional ByRef file As String = Nothing) As Main
         file = WriteModel(TempDir(), "m.p3d", TwoLods())
         Dim f As New Main
-        Using a As New Answerer("Open")
+        Using a As New DialogCatcher("Open")
             f.Show()
             CType(Fld(f, "OpenFileDialogP3d"), OpenFileDialog).FileName = file
             Run(f, "CallOpenP3d")
@@ -90,7 +90,7 @@ Public Class MainTests
     End Function
 
     Private Shared Sub Close(ByVal f As Main)
-        Using a As New Answerer("No")
+        Using a As New DialogCatcher("No")
             f.Close()
         End Using
         f.Dispose()
@@ -102,7 +102,7 @@ Public Class MainTests
         SetSetting("TextureRootDir", "")
         SetSetting("ApplicationMaximized", True)
         Dim f As New Main
-        Using a As New Answerer()
+        Using a As New DialogCatcher()
             f.Show()
             Assert.Contains(a.Texts, Function(t) t.StartsWith("Browse For Folder"))
         End Using
@@ -128,7 +128,7 @@ Public Class MainTests
         IO.File.WriteAllBytes(Path.Combine(dir, "odol.p3d"), New Byte() {79, 68, 79, 76, 7, 0, 0, 0, 1, 0, 0, 0})
         IO.File.WriteAllBytes(Path.Combine(dir, "junk.p3d"), Text.Encoding.ASCII.GetBytes("JUNKJUNKJUNK"))
         For Each name As String In {"odol.p3d", "junk.p3d"}
-            Using a As New Answerer("Open")
+            Using a As New DialogCatcher("Open")
                 CType(Fld(f, "OpenFileDialogP3d"), OpenFileDialog).FileName = Path.Combine(dir, name)
                 Run(f, "CallOpenP3d")
                 Assert.Contains(a.Texts, Function(t) t.Contains("Error Main.Open: invalid file"))
@@ -334,7 +334,7 @@ Public Class MainTests
         Assert.Equal(102, CInt(Setting("FaceTransparency")))
         Close(f)
         Dim g As New Main
-        Using a As New Answerer()
+        Using a As New DialogCatcher()
             g.Show()
         End Using
         Assert.Equal(102, g.FaceBrush.Color.A)
@@ -372,13 +372,13 @@ Public Class MainTests
         Assert.True(m.readFromFile(file))
         Assert.Equal(0.5, m.Lods(0).Polygons(0).Vertice(0).U, 2)
         Dim other As String = Path.Combine(TempDir(), "b.p3d")
-        Using a As New Answerer("Save")
+        Using a As New DialogCatcher("Save")
             CType(Fld(f, "SaveFileDialogP3d"), SaveFileDialog).FileName = other
             Run(f, "CallSaveP3dAs")
         End Using
         Assert.True(m.readFromFile(other))
         Key(f, Keys.Shift Or Keys.U)
-        Using a As New Answerer("Cancel")
+        Using a As New DialogCatcher("Cancel")
             f.Close()
             Assert.Contains(a.Texts, Function(t) t.Contains("P3d is not saved. Save now ?"))
         End Using
@@ -391,7 +391,7 @@ Public Class MainTests
         Dim f As Main = OpenTwoLods()
         Dim dir As String = TempDir()
         For Each all As Boolean In {True, False}
-            Using a As New Answerer("Save")
+            Using a As New DialogCatcher("Save")
                 CType(Fld(f, "SaveMapDialog"), SaveFileDialog).FileName = Path.Combine(dir, all & ".png")
                 Run(f, "CallExportMap", all)
             End Using
@@ -409,7 +409,7 @@ Public Class MainTests
         Dim f As Main = OpenTwoLods()
         Dim old As Object = Setting("TextureRootDir")
         Dim dir As String = TempDir()
-        Using a As New Answerer("OK")
+        Using a As New DialogCatcher("OK")
             CType(Fld(f, "FolderBrowserDialog1"), FolderBrowserDialog).SelectedPath = dir
             f.CallSetRootDir()
         End Using
@@ -423,54 +423,11 @@ Public Class MainTests
     <Fact>
     Public Sub AboutShowsNameAndVersion()
         Dim f As Main = OpenTwoLods()
-        Using a As New Answerer()
+        Using a As New DialogCatcher()
             CType(Fld(f, "AboutToolStripMenuItem"), ToolStripMenuItem).PerformClick()
             Assert.Contains(a.Texts, Function(t) t.StartsWith("About P3d Unwrap") And t.Contains("P3d Unwrap version 1.1.5"))
         End Using
         Close(f)
     End Sub
 
-    ''' <summary>
-    ''' Like DialogCatcher, for the dialogs the program fills from what the test set: on each new
-    ''' modal form it keeps the texts, then presses the named button (Open, Save, OK...) if the form
-    ''' has one, or closes it.
-    ''' </summary>
-    Private Class Answerer
-        Implements IDisposable
-        Public ReadOnly Texts As New List(Of String)
-        Private ReadOnly button As String
-        Private ReadOnly timer As New Timer With {.Interval = 50}
-        Private ReadOnly before As New List(Of Form)
-
-        Public Sub New(Optional ByVal button As String = "")
-            Me.button = button
-            before.AddRange(Application.OpenForms.Cast(Of Form))
-            AddHandler timer.Tick, AddressOf Answer
-            timer.Start()
-        End Sub
-
-        Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
-            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                If before.Contains(f) OrElse Not f.Modal Then Continue For
-                before.Add(f)
-                Dim controls As New List(Of Control)
-                Dim todo As New Stack(Of Control)(f.Controls.Cast(Of Control))
-                While todo.Count > 0
-                    Dim c As Control = todo.Pop()
-                    controls.Add(c)
-                    For Each child As Control In c.Controls : todo.Push(child) : Next
-                End While
-                ' Mono's message box draws its text itself and keeps it in a private field.
-                Dim strings = f.GetType().GetFields(Flags).Where(Function(fi) fi.FieldType Is GetType(String)).Select(Function(fi) CStr(fi.GetValue(f)))
-                Texts.Add(f.Text & ": " & String.Join(" ", strings.Concat(controls.Select(Function(c) c.Text))))
-                Dim b As Button = controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text = button)
-                If b IsNot Nothing Then b.PerformClick() Else f.Close()
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            timer.Stop()
-            timer.Dispose()
-        End Sub
-    End Class
 End Class
