@@ -445,6 +445,8 @@ Partial Public Class Main
         'sauver ce qu'on etait en train de creer avant de changer de bord de menu.
 
         Dim i As Integer = ListBoxLods.SelectedIndex
+        ' Clearing the list raises this with SelectedIndex -1, as in the texture handler above.
+        If i = -1 Then Exit Sub
         selectedLod = model.Maps(maps.selectedIndex()).lods(i)
         selectedMap = selectedLod.GetLodMap(maps.selectedTexture())
 
