@@ -13,6 +13,12 @@ Partial Public Class Main
     Private Sub ToolStripFileSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripFileSave.Click
         Call CallSaveP3d()
     End Sub
+    Private Sub ToolStripUndo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripUndo.Click
+        Call CallUndo(False)
+    End Sub
+    Private Sub ToolStripRedo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripRedo.Click
+        Call CallUndo(True)
+    End Sub
     Private Sub ToolStripUsePin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripUsePin.Click
         Call CallUsePin()
     End Sub

@@ -101,7 +101,7 @@ Partial Public Class Main
                     Case Keys.NumPad8
                         'Move Up: Ctrl + NumPad 8
                         If CtrlKeys = 2 Then
-                            SelectedVertice.MoveVertice(0, -1)
+                            SelectedVertice.MoveVertice(0, -1) : selectedLod.LoadMapObjects() : Saved = False : CallAddUndo()
                         Else
                             Yrender += 25
                         End If
@@ -110,7 +110,7 @@ Partial Public Class Main
                     Case Keys.NumPad2
                         'Move down: Ctrl + NumPad 2
                         If CtrlKeys = 2 Then
-                            SelectedVertice.MoveVertice(0, 1)
+                            SelectedVertice.MoveVertice(0, 1) : selectedLod.LoadMapObjects() : Saved = False : CallAddUndo()
                         Else
                             Yrender -= 25
                         End If
@@ -119,7 +119,7 @@ Partial Public Class Main
                     Case Keys.NumPad4
                         'Move left: Ctrl + NumPad 4
                         If CtrlKeys = 2 Then
-                            SelectedVertice.MoveVertice(-1, 0)
+                            SelectedVertice.MoveVertice(-1, 0) : selectedLod.LoadMapObjects() : Saved = False : CallAddUndo()
                         Else
                             Xrender += 25
                         End If
@@ -128,7 +128,7 @@ Partial Public Class Main
                     Case Keys.NumPad6
                         'Move right: Ctrl + NumPad 6
                         If CtrlKeys = 2 Then
-                            SelectedVertice.MoveVertice(1, 0)
+                            SelectedVertice.MoveVertice(1, 0) : selectedLod.LoadMapObjects() : Saved = False : CallAddUndo()
                         Else
                             Xrender -= 25
                         End If

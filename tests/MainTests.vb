@@ -205,8 +205,14 @@ Public Class MainTests
         Key(f, Keys.Control Or Keys.M)
         Drag(f, MouseButtons.Right, Px(f, 0.3, 0.3), Px(f, 0.4, 0.35))
         AssertUV(0.3, 0.15, Quad(f)(0))
-        ' Ctrl+numpad moves by a whole texture.
+        ' Ctrl+numpad moves by a whole texture, as an undo step of its own that marks the model unsaved.
+        Key(f, Keys.Control Or Keys.S)
         Key(f, Keys.Control Or Keys.NumPad2)
+        AssertUV(0.3, 1.15, Quad(f)(0))
+        Assert.True(CType(Fld(f, "ToolStripStatusSaved"), ToolStripStatusLabel).Available)
+        Key(f, Keys.Control Or Keys.Z)
+        AssertUV(0.3, 0.15, Quad(f)(0))
+        Key(f, Keys.Control Or Keys.Y)
         AssertUV(0.3, 1.15, Quad(f)(0))
         Close(f)
     End Sub
@@ -317,9 +323,10 @@ Public Class MainTests
         Key(f, Keys.Control Or Keys.R)
         Key(f, Keys.Control Or Keys.Z)
         AssertUV(0.2, 0.1, Quad(f)(0))
-        Key(f, Keys.Control Or Keys.Z)
+        ' The toolbar's Undo and Redo buttons.
+        CType(Fld(f, "ToolStripUndo"), ToolStripButton).PerformClick()
         AssertUV(0.1, 0.1, Quad(f)(0))
-        Key(f, Keys.Control Or Keys.Y)
+        CType(Fld(f, "ToolStripRedo"), ToolStripButton).PerformClick()
         AssertUV(0.2, 0.1, Quad(f)(0))
         Close(f)
     End Sub
