@@ -381,7 +381,7 @@ Public Class rtm
                 If i = index + 1 Then j = i + 1
                 FrameDuration = newRtm.GetFrameDuration(j - 1, False) / ScaleFactor
                 Frames(i).Time = Frames(i - 1).Time + FrameDuration
-                j = i + 1
+                j += 1
             Next
 
             Frames(FrameCount - 1).Time = 1

@@ -211,7 +211,8 @@ Namespace Microsoft.DirectX.Direct3D
         End Function
         Public Shared Function FromFile(ByVal device As Device, ByVal srcFile As String, ByVal width As Integer, ByVal height As Integer, ByVal mipLevels As Integer,
                                         ByVal usage As Usage, ByVal format As Format, ByVal pool As Pool, ByVal filter As Filter, ByVal mipFilter As Filter, ByVal colorKey As Integer) As Texture
-            Return New Texture(New Bitmap(srcFile))
+            ' Read through a stream: libgdiplus does not map the backslashes of a model's texture path.
+            Return FromStream(device, IO.File.OpenRead(srcFile))
         End Function
     End Class
 

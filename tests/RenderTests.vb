@@ -116,7 +116,14 @@ Public Class RenderTests
         Using d As New DialogCatcher, pic As New PictureBox With {.Size = New Size(200, 100)}
             Dim display As New d3dDisplay
             Dim settings As New d3dDisplay.TrenderSettings With {.pic3d = pic}
-            Assert.True(display.InitializeGraphics(lod, TempDir(), settings))
+            Dim dir As String = TempDir()
+            Directory.CreateDirectory(Path.Combine(dir, "data"))
+            Using jpg As New Bitmap(8, 4)
+                jpg.Save(Path.Combine(dir, "data", "b.jpg"), Imaging.ImageFormat.Jpeg)
+            End Using
+            Assert.True(display.InitializeGraphics(lod, dir & Path.DirectorySeparatorChar, settings))
+            ' The JPG texture, named data\b.jpg in the model, is loaded at its pixel size.
+            Assert.Equal(New Size(8, 4), CType(Member(display, "m_Textures"), Texture())(1).Bitmap.Size)
             display.Render(settings)
             Dim vb() As VertexBuffer = CType(Member(display, "m_Vertices"), VertexBuffer())
             ' The quad becomes triangles 0,1,2 and 0,2,3.

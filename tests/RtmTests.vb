@@ -76,6 +76,10 @@ Public Class RtmTests
             Assert.Equal("1.000 2.000 3.000", Moved(anim.Frames(2).Moves(1).Transform, 0, 0, 0))
             anim.DeleteFrame(1, True, True)
             AssertTimesAndOrder(anim)
+            ' The frames after a deleted one keep their own gaps (.2 .3 .4 over .9).
+            Dim uneven As rtm = MakeRtm(New String() {"head"}, New Single() {0, 0.1F, 0.3F, 0.6F, 1})
+            uneven.DeleteFrame(0, True, True)
+            Assert.Equal(New Double() {0, 0.2222, 0.5556, 1}, uneven.Frames.Select(Function(f) Math.Round(f.Time, 4)).ToArray())
             anim.DeleteFrame(anim.FrameCount - 1, True, True)
             AssertTimesAndOrder(anim)
             anim.MergeWith(other)
