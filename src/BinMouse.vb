@@ -88,8 +88,9 @@ Public Class BinMouse
             If Phone.IsConnected = True Then Throw New Exception("MsMouse cannot reconnect.")
 
             ' Share mode 0 asks for exclusive access, and disposition 3 is OPEN_EXISTING, so the
-            ' device must already exist.
-            Phandle = CreateFile("MVN_DEV", GENERIC_READ Or GENERIC_WRITE, 0, IntPtr.Zero, 3, FILE_FLAG_OVERLAPPED, 0)
+            ' device must already exist. No flags: the run loop reads synchronously, without an
+            ' overlapped structure.
+            Phandle = CreateFile("MVN_DEV", GENERIC_READ Or GENERIC_WRITE, 0, IntPtr.Zero, 3, 0, 0)
             ' A failed CreateFile returns INVALID_HANDLE_VALUE (-1), which this check also
             ' rejects.
             If Phandle <= 0 Then
@@ -102,10 +103,11 @@ Public Class BinMouse
         End Sub
 
         Public Sub Disconnect()
-            ' The flag is cleared before CloseHandle, so even a failed close leaves the object
-            ' marked disconnected.
+            ' The flags are cleared before CloseHandle, so even a failed close leaves the object
+            ' marked disconnected, and the run loop ends after its current read.
             If Phone.IsConnected = True Then
                 Me.Phone.IsConnected = False
+                StopRunloop()
             Else
                 Throw New Exception("MsMouse cannot disconnect unconnected device.")
             End If

@@ -200,8 +200,8 @@ Public Class LinkProfile
         If CompIndex <> -1 Then
             Comp = Links(CompIndex)
 
-            ' The deleted node's children are handed up to its parent. This only happens when the
-            ' deleted node has a parent.
+            ' The deleted node's children are handed up to its parent; without a parent they become
+            ' roots.
             If Not Comp.parent Is Nothing Then
                 Comp.parent.RemoveChild(CompName) 'Remove Childreferences
                 If Not Comp.children Is Nothing Then
@@ -210,6 +210,10 @@ Public Class LinkProfile
                         Comp.children(i).parent = Comp.parent
                     Next
                 End If
+            ElseIf Not Comp.children Is Nothing Then
+                For i = 0 To Comp.children.Length - 1
+                    Comp.children(i).parent = Nothing
+                Next
             End If
             Comp = Nothing
             'Remove component entries from array

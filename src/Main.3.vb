@@ -652,6 +652,8 @@ Partial Public Class Main
 
         Catch ex As Exception
             MsgBox("Error Main.Open: " + ex.Message, vbCritical + vbOKOnly, "Error...")
+            ' An open that throws part way, such as a model without textures, unlocks the preview.
+            CallLockRender(False)
         End Try
 
     End Sub
@@ -752,6 +754,7 @@ Partial Public Class Main
             g.DrawPath(Pens.White, gp)
 
             faceMap.Save(SaveMapDialog.FileName)
+            gp.Dispose() : g.Dispose() : faceMap.Dispose()
 
         End If
 

@@ -191,13 +191,13 @@ Partial Public Class Main
     Private Sub drawbackgroundGrid()
         Dim var As Integer
         'Dessine verticalement
-        For var = CInt(-1 * Round(1 + Xrender / W)) To CInt(PictureBox1.Width / ScaleRender / W + 1)
+        For var = CInt(-1 * Round(1 + Xrender / W)) To CInt((PictureBox1.Width - Xrender) / W + 1)
             ' Lines W and H apart, so each grid cell is one repeat of the texture. The pan offset
             ' is subtracted because the transform already shifts by it.
             render.DrawLine(Pens.Black, var * W, -1 * Yrender, var * W, PictureBox1.Height - Yrender)
         Next
         'Dessine horizontalement
-        For var = CInt(-1 * Round(1 + Yrender / H)) To CInt(PictureBox1.Height / ScaleRender / H + 1)
+        For var = CInt(-1 * Round(1 + Yrender / H)) To CInt((PictureBox1.Height - Yrender) / H + 1)
             render.DrawLine(Pens.Black, -1 * Xrender, var * H, PictureBox1.Width - Xrender, var * H)
         Next
     End Sub
@@ -293,6 +293,7 @@ Partial Public Class Main
         render.FillPath(FaceBrush, FaceRect) : render.DrawPath(FacePen, FaceRect)
         render.FillPath(SFaceBrush, FaceSelect) : render.DrawPath(SFacePen, FaceSelect)
         render.DrawPath(SFacePen2, VertRect) : render.DrawPath(SFacePen, VertSelect)
+        FaceRect.Dispose() : FaceSelect.Dispose() : VertRect.Dispose() : VertSelect.Dispose()
     End Sub
 
     Private Sub DrawSelectionRectangle()
@@ -327,7 +328,8 @@ Partial Public Class Main
 
     Private Sub DrawRotate()
         Dim rotCentre As New Drawing.Point
-        If bSelectionRotated And (bDoNotShowRotate = False) Then
+        If bSelectionRotated Then
+            ' The first paint of a drag after a 90 degree turn skips the wedge and clears the flag.
             If bDoNotShowRotate Then
                 bDoNotShowRotate = False
             Else
@@ -385,7 +387,9 @@ Partial Public Class Main
                 render.DrawImage(image, 0, 0, W, H)
                 ' Gray overlay with alpha 255 - TextureTransparency: 255 leaves the texture fully
                 ' visible, 0 hides it.
-                render.FillRectangle(New SolidBrush(Color.FromArgb(255 - TextureTransparency, Color.Gray)), 0, 0, W, H)
+                Using overlay As New SolidBrush(Color.FromArgb(255 - TextureTransparency, Color.Gray))
+                    render.FillRectangle(overlay, 0, 0, W, H)
+                End Using
                 DrawBackGroundLod()
                 DrawSelectedLod()
                 DrawPin()

@@ -140,7 +140,7 @@ Partial Public Class Main
                         CallZoomIn(1.25, New Point(PictureBox1.Width * 0.5, PictureBox1.Height * 0.5))
 
 
-                    Case Keys.Subtract, Keys.OemOpenBrackets
+                    Case Keys.Subtract, Keys.OemOpenBrackets, Keys.OemMinus
                         CallZoomOut(1.25, New Point(PictureBox1.Width * 0.5, PictureBox1.Height * 0.5))
 
                     Case Keys.Multiply

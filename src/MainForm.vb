@@ -89,10 +89,10 @@ Partial Public Class MainForm
 
         Dim ViewMenu As windowsforms.menuitem = New Windows.Forms.MenuItem("&View")
         ViewMenu.MenuItems.Add(New windowsforms.menuitem("-"))
-        ViewMenu.MenuItems.Add(New windowsforms.menuitem("&Wireframe Mode", New EventHandler(AddressOf FillSolid_Click), Shortcut.CtrlW))
-        ViewMenu.MenuItems.Add(New windowsforms.menuitem("&Solid Mode", New EventHandler(AddressOf WireFrame_Click), Shortcut.CtrlQ))
+        ViewMenu.MenuItems.Add(New windowsforms.menuitem("&Wireframe Mode", New EventHandler(AddressOf WireFrame_Click), Shortcut.CtrlW))
+        ViewMenu.MenuItems.Add(New windowsforms.menuitem("&Solid Mode", New EventHandler(AddressOf FillSolid_Click), Shortcut.CtrlQ))
         ViewMenu.MenuItems.Add(New windowsforms.menuitem("&Texture Mode", New EventHandler(AddressOf TextureMode_Click), Shortcut.CtrlL))
-        ViewMenu.MenuItems.Add(New windowsforms.menuitem("&WireFrame Overlay", New EventHandler(AddressOf TextureWires_Click), Shortcut.CtrlD))
+        ViewMenu.MenuItems.Add(New windowsforms.menuitem("&WireFrame Overlay", New EventHandler(AddressOf TextureWires_Click), Shortcut.CtrlShiftW))
         Me.MainMenu.MenuItems.Add(ViewMenu)
 
     End Sub
@@ -123,19 +123,20 @@ Partial Public Class MainForm
 
 
     ''' <summary>
-    ''' Reads one fixed .hpr path through P3dXml.ReadHpr. No file dialog is shown.
+    ''' Reads the .hpr file chosen in the file dialog through P3dXml.ReadHpr; Nothing when the
+    ''' dialog is cancelled.
     ''' </summary>
     Private Function OpenXmlFile() As XmlDocument
-        Const cFilename As String = "C:\Documents and Settings\zentebex\Local Settings\Temp\dcs-2007-12-18-184526499\import\libertadeb2_00.hpr"
+        If ChooseFile.ShowDialog() <> DialogResult.OK Then Return Nothing
 
-        Return P3dXml.ReadHpr(cFilename)
+        Return P3dXml.ReadHpr(ChooseFile.FileName)
     End Function
 
     ''' <summary>
-    ''' Always writes to one fixed .hpr path, whatever file the document was read from.
+    ''' Writes back to the .hpr file the document was read from.
     ''' </summary>
     Private Sub SaveXmlFile(ByVal xmlDoc As XmlDocument)
-        P3dXml.WriteHpr(xmlDoc, "C:\Program Files\Example Studio\Prototype 2\media\gamedata\3dart\v2v3_newironmount.hpr")
+        P3dXml.WriteHpr(xmlDoc, ChooseFile.FileName)
     End Sub
 
     Private Sub Lala(ByVal xmlDoc As XmlDocument)

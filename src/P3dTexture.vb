@@ -106,8 +106,10 @@ Public Class P3dTexture
                     End If
                 Next y
             Next x
+            gr.Dispose()
             Me.Checkers(i) = BitmapColor
         Next
+        checkBrush.Dispose()
     End Sub
 
 End Class

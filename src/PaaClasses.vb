@@ -143,10 +143,11 @@ Public Class PaaMipmap
                                 AlphaDepth = 8
                             End If
                         Case "4444"
-                            a = ((currentByte >> 12)) * 16
-                            r = CType((currentByte >> 8 And 15) * 16 * a / 255, Integer)
-                            g = CType((currentByte >> 4 And 15) * 16 * a / 255, Integer)
-                            b = CType((currentByte And 15) * 16 * a / 255, Integer)
+                            ' 17 spreads a nibble over 0 to 255, so 15 is fully opaque.
+                            a = ((currentByte >> 12)) * 17
+                            r = CType((currentByte >> 8 And 15) * 17 * a / 255, Integer)
+                            g = CType((currentByte >> 4 And 15) * 17 * a / 255, Integer)
+                            b = CType((currentByte And 15) * 17 * a / 255, Integer)
                             If a < 255 Then
                                 AlphaDepth = 4
                             End If
@@ -250,8 +251,9 @@ Public Class Paa
     Public FileName As String, Type() As Byte, Tags() As PaaTag, MipMaps() As PaaMipmap
 
     Public Sub ReadFromPaa()
+        Dim PaaStream As FileStream = Nothing
         Try
-            Dim PaaStream As FileStream = New FileStream(FileName, FileMode.Open, FileAccess.Read, FileShare.Read)
+            PaaStream = New FileStream(FileName, FileMode.Open, FileAccess.Read, FileShare.Read)
 
             Dim PaaReader As BinaryReader = New BinaryReader(PaaStream)
 
@@ -306,6 +308,7 @@ Public Class Paa
 
             PaaStream.Close()
         Catch ex As Exception
+            If Not PaaStream Is Nothing Then PaaStream.Close()
             MsgBox("Error PaaClass.ReadFromPaa: " & ex.Message, MsgBoxStyle.Critical, "Error...")
         End Try
     End Sub

@@ -41,6 +41,7 @@ Partial Public Class d3dDisplay
     Public Sub clear()
         If Not (m_Device Is Nothing) Then
             m_Device.Dispose()
+            m_Device = Nothing
         End If
     End Sub
 
@@ -287,6 +288,8 @@ Partial Public Class d3dDisplay
                                 bmp.Save(stream, Imaging.ImageFormat.Bmp)
                                 stream.Seek(0, SeekOrigin.Begin)
                                 m_Textures(i) = TextureLoader.FromStream(m_Device, stream)
+                                stream.Close()
+                                bmp.Dispose()
                                 m_TexturesAlphaDepth(i) = Paa.MipMaps(0).AlphaDepth
                             Case "jpg", "jpeg"
                                 m_Textures(i) = TextureLoader.FromFile(m_Device, path, 0, 0, 1, CType(0, Usage), Direct3D.Format.A8B8G8R8, Pool.Default, Direct3D.Filter.None, Direct3D.Filter.None, &HFFFF)
@@ -357,16 +360,16 @@ Partial Public Class d3dDisplay
         m_Device.BeginScene()
 
         m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MinFilter, Direct3D.TextureFilter.Anisotropic)
-        m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MipFilter, Direct3D.TextureFilter.Anisotropic)
+        m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MipFilter, Direct3D.TextureFilter.Linear)
         m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MaxAnisotropy, 50)
         m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MagFilter, 5)
 
-        Select Case CInt(Rsettings.FillMode)
-            Case 0
+        Select Case Rsettings.FillMode
+            Case Direct3D.FillMode.WireFrame
                 m_Device.RenderState.FillMode = Direct3D.FillMode.WireFrame
-            Case 1
+            Case Direct3D.FillMode.Solid
                 m_Device.RenderState.FillMode = Direct3D.FillMode.Solid
-            Case 2
+            Case Direct3D.FillMode.Point
                 m_Device.RenderState.FillMode = Direct3D.FillMode.Solid
         End Select
 
@@ -445,7 +448,7 @@ Partial Public Class d3dDisplay
             vUpVec = New Vector3(0.0F, 1.0F, 0.0F)
             matWorld.Multiply(Matrix.LookAtLH(vEyePt, vLookatPt, vUpVec))
             'Orthogonal
-            m_Device.Transform.Projection = Matrix.OrthoRH(CSng(wRatio), CSng(1.0 / wRatio), 10, -10)
+            m_Device.Transform.Projection = Matrix.OrthoRH(CSng(wRatio), 1, 10, -10)
         End If
 
         ' The world transform is never set, so the whole model transform lives in the View

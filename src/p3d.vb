@@ -21,11 +21,12 @@ Public Class p3d
 
     ' DESC: read all content of a p3d file
     Public Function readFromFile(ByVal filename As String) As Boolean
+        Dim binReader As BinaryReader = Nothing
         Try
             Dim version_ok As Boolean = False
 
             Dim binFile As New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read)
-            Dim binReader As New BinaryReader(binFile)
+            binReader = New BinaryReader(binFile)
 
             ' lecture du p3d dans l'ordre
 
@@ -78,7 +79,8 @@ Public Class p3d
             Return version_ok
 
         Catch a As Exception
-            ' After an error the function returns False, the Boolean default.
+            ' After an error the file is closed and the function returns False, the Boolean default.
+            If Not binReader Is Nothing Then binReader.Close()
             MsgBox("Error P3dClass.ReadFromP3d: " + a.Message, MsgBoxStyle.Critical, "Error...")
         End Try
 
@@ -115,8 +117,9 @@ Public Class p3d
     End Sub
 
     Public Sub WriteToFile(ByVal filename As String)
+        Dim binFile As BinaryWriter = Nothing
         Try
-            Dim binFile As New BinaryWriter(File.Create(filename))
+            binFile = New BinaryWriter(File.Create(filename))
 
             ' The write order mirrors the read order: signature, version, lod count, lods, then
             ' the path.
@@ -138,6 +141,7 @@ Public Class p3d
 
             binFile.Close()
         Catch a As Exception
+            If Not binFile Is Nothing Then binFile.Close()
             MsgBox("Error P3dClass.WriteP3d: " + a.Message, MsgBoxStyle.Critical, "Error...")
         End Try
     End Sub
@@ -193,7 +197,8 @@ Public Class p3d
                 End If
             Next
 
-            MapCount = Maps.Length
+            ' Lods without faces have no texture list, so a model of such lods has no maps.
+            If Maps Is Nothing Then MapCount = 0 Else MapCount = Maps.Length
         Catch a As Exception
             MsgBox("Error P3dClass.LoadMaps: " + a.Message, MsgBoxStyle.Critical, "Error...")
         End Try

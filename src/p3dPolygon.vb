@@ -29,9 +29,10 @@ Public Class p3dPolygon
         StrTextureName = BConv.BytesToStr(TextureName)
         Dim i As Integer = 0
 
-        ' Only triangles and quads are accepted.
+        ' Only triangles and quads are accepted. Another count is a broken record: the read stops
+        ' here, and P3dLod.ReadFromFile reports it and passes it on, so the file is refused.
         If iVertexCount <> &H3 And iVertexCount <> &H4 Then
-            MsgBox("error polygon, vertexcount is invalid")
+            Throw New System.IO.InvalidDataException("error polygon, vertexcount is invalid")
         Else
             ' All four records are read so the record size stays fixed. Only the first
             ' iVertexCount records are linked to shared vertices below.

@@ -58,7 +58,8 @@ Public Class p3dVertex
 
     Public Sub SetSelect(ByVal sel As Boolean)
         selected = sel
-        ' Needs at least one registered polygon vertex. For Each over a Nothing array throws.
+        ' A vertex that no polygon uses has no polygon vertices to pass the selection on to.
+        If MyPolygonVertices Is Nothing Then Exit Sub
         For Each pol As p3dPolygonVertex In MyPolygonVertices
             pol.SetSelect(sel)
         Next

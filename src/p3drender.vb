@@ -92,10 +92,9 @@ Partial Public Class p3dRender
                     m.Multiply(Matrix.RotationX(.angleX))
                     m.Multiply(Matrix.Translation(.offsetX, .offsetY, 0))
                     m.Multiply(Matrix.LookAtLH(New Vector3(0 * .wScale, 0 * .wScale, -4 * .wScale), New Vector3(0, 0, 0), New Vector3(0, 1, 0)))
-                    ' The orthographic volume is ratio by 1/ratio, for example 1.333 by 0.75 for
-                    ' an 800x600 box. The camera distance therefore does not change the apparent
-                    ' size here.
-                    D3D_Device.Transform.Projection = Matrix.OrthoRH(CSng(ratio), CSng(1 / ratio), 10.0!, -10.0!)
+                    ' The orthographic volume is ratio by 1, for example 1.333 by 1 for an 800x600
+                    ' box. The camera distance therefore does not change the apparent size here.
+                    D3D_Device.Transform.Projection = Matrix.OrthoRH(CSng(ratio), 1, 10.0!, -10.0!)
                 End If
 
                 D3D_Device.Transform.View = m
@@ -161,7 +160,8 @@ Partial Public Class p3dRender
     Public Function D3D_InitDevice() As Boolean
         Dim pp As New PresentParameters
         pp.Windowed = True
-        pp.SwapEffect = SwapEffect.Flip
+        ' Multisampling requires the discard swap effect.
+        pp.SwapEffect = SwapEffect.Discard
         pp.EnableAutoDepthStencil = True
         pp.AutoDepthStencilFormat = DepthFormat.D16
         pp.MultiSample = D3D_Settings.AA
@@ -241,7 +241,7 @@ Partial Public Class p3dRender
                     .Clear(ClearFlags.Target Or ClearFlags.ZBuffer, Color.Gray, 1, 0)
                     .BeginScene()
                     .SetSamplerState(0, SamplerStageStates.MinFilter, 3)
-                    .SetSamplerState(0, SamplerStageStates.MipFilter, 3)
+                    .SetSamplerState(0, SamplerStageStates.MipFilter, 2)
                     .SetSamplerState(0, SamplerStageStates.MaxAnisotropy, 50)
                     .SetSamplerState(0, SamplerStageStates.MagFilter, 5)
                     .RenderState.FillMode = D3D_Settings.FillMode

@@ -17,7 +17,7 @@ Partial Public Class p3dRender2
         Private tmp_PolyFaceCount() As Integer
         ''' <summary>
         ''' Must run before addPoly, which indexes into the bucket arrays this creates. Leaves all
-        ''' four buckets empty with zero faces.
+        ''' four buckets empty with zero faces, and releases the map's buffers and texture.
         ''' </summary>
         Public Sub ClearPoly()
             tmp_Poly = Nothing
@@ -31,9 +31,13 @@ Partial Public Class p3dRender2
 
             If Not m_VertexBuffer Is Nothing Then
                 For i = 0 To 3
-                    m_VertexBuffer(i).Dispose()
+                    If Not m_VertexBuffer(i) Is Nothing Then m_VertexBuffer(i).Dispose()
                 Next
                 m_VertexBuffer = Nothing
+            End If
+            If Not m_Texture Is Nothing Then
+                m_Texture.Dispose()
+                m_Texture = Nothing
             End If
         End Sub
         Public Sub addPoly(ByRef poly As p3dPolygon)
@@ -72,7 +76,8 @@ Partial Public Class p3dRender2
         Public Sub ReloadVertexBuffers(ByRef device As Microsoft.DirectX.Direct3D.Device, ByRef bmp As Bitmap)
             If Not m_VertexBuffer Is Nothing Then
                 For Each vb As Microsoft.DirectX.Direct3D.VertexBuffer In m_VertexBuffer
-                    vb.Dispose()
+                    ' Empty buckets hold no buffer.
+                    If Not vb Is Nothing Then vb.Dispose()
                 Next
                 m_VertexBuffer = Nothing
             End If
@@ -113,15 +118,17 @@ Partial Public Class p3dRender2
             bmp.Save(str, System.Drawing.Imaging.ImageFormat.Bmp)
             str.Seek(0, IO.SeekOrigin.Begin)
 
+            If Not m_Texture Is Nothing Then m_Texture.Dispose()
             m_Texture = Microsoft.DirectX.Direct3D.TextureLoader.FromStream( _
               device, str)
         End Sub
-        Public Sub Render(ByRef device As Microsoft.DirectX.Direct3D.Device)
+        Public Sub Render(ByRef device As Microsoft.DirectX.Direct3D.Device, ByVal ShowHiddenFaces As Boolean)
             Try
 
                 Dim i As Integer
                 For i = 0 To 3
-                    If tmp_PolyFaceCount(i) > 0 Then
+                    ' Buckets 2 and 3 hold hidden polygons, drawn only when hidden faces are shown.
+                    If tmp_PolyFaceCount(i) > 0 And (i < 2 Or ShowHiddenFaces) Then
                         If Not m_Texture Is Nothing Then
                             device.SetStreamSource(0, m_VertexBuffer(i), 0)
                             device.SetTexture(0, m_Texture)
@@ -171,6 +178,12 @@ Partial Public Class p3dRender2
 
     Public Sub LoadPolygons()
         Dim maxTexIndex As Integer = -1
+        ' The maps of the previous lod give back their buffers and textures before they are replaced.
+        If Not m_Maps Is Nothing Then
+            For Each objTmap As Tmap In m_Maps
+                objTmap.ClearPoly()
+            Next
+        End If
         ' A map is created only when a texture index is one above the highest seen so far. Indices
         ' must first appear in ascending order with no gaps, or the index on the next line falls
         ' outside m_Maps. With maxTexIndex starting at -1, the maps are rebuilt from index 0.
@@ -227,8 +240,10 @@ Partial Public Class p3dRender2
                   New Vector3(0.0, 0, 0.0), _
                   New Vector3(0.0, 1.0, 0.0)))
 
-                ' For an 800 by 400 box, ar is 2, giving a view volume 2 units wide and 0.5 high.
-                m_Device.Transform.Projection = Matrix.OrthoRH(CSng(ar), CSng(1 / ar), 10, -10)
+                ' For an 800 by 400 box, ar is 2, giving a view volume 2 units wide and 1 high. With
+                ' near and far swapped, the right-handed call equals OrthoLH(ar, 1, -10, 10) and
+                ' keeps nearer faces in front under the left-handed view.
+                m_Device.Transform.Projection = Matrix.OrthoRH(CSng(ar), 1, 10, -10)
             End If
             m_Device.Transform.View = mtx
         End With
@@ -315,6 +330,7 @@ Partial Public Class p3dRender2
     Public Sub ClearDevice()
         If Not m_Device Is Nothing Then
             m_Device.Dispose()
+            m_Device = Nothing
         End If
     End Sub
 
@@ -350,9 +366,12 @@ Partial Public Class p3dRender2
 
                 ' With alpha blending on, the result depends on draw order: maps by texture index,
                 ' and within each map the buckets in order 0 to 3.
-                For Each objTmap As Tmap In m_Maps
-                    objTmap.Render(m_Device)
-                Next
+                ' Before the first LoadP3dLod there are no maps to draw.
+                If Not m_Maps Is Nothing Then
+                    For Each objTmap As Tmap In m_Maps
+                        objTmap.Render(m_Device, m_Rsettings.ShowHiddenFaces)
+                    Next
+                End If
 
                 m_Device.EndScene()
 

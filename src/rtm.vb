@@ -71,52 +71,54 @@ Public Class rtm
 
             Dim fs As New FileStream(FileName, FileMode.Open, FileAccess.Read, FileShare.Read)
             Dim br As New BinaryReader(fs)
+            ' The file is closed whether the read ends or a short file throws.
+            Try
+                ' Header: 8 signature chars, three TotalMove singles, then frame and component counts
+                ' as UInt32 (28 bytes), followed by one 32-byte name per component.
+                Signature = New String(br.ReadChars(8))
 
-            ' Header: 8 signature chars, three TotalMove singles, then frame and component counts
-            ' as UInt32 (28 bytes), followed by one 32-byte name per component.
-            Signature = New String(br.ReadChars(8))
+                TotalMove.X = br.ReadSingle
+                TotalMove.Y = br.ReadSingle
+                TotalMove.Z = br.ReadSingle
 
-            TotalMove.X = br.ReadSingle
-            TotalMove.Y = br.ReadSingle
-            TotalMove.Z = br.ReadSingle
+                FrameCount = CInt(br.ReadUInt32)
+                ComponentCount = CInt(br.ReadUInt32)
 
-            FrameCount = CInt(br.ReadUInt32)
-            ComponentCount = CInt(br.ReadUInt32)
+                Init()
 
-            Init()
-
-            For i = 0 To ComponentCount - 1
-                c1 = br.ReadBytes(32)
-                ComponentNameList(i) = BConv.BytesToStr(c1)
-                ComponentList(i) = BConv.StringTozstr32(ComponentNameList(i))
-            Next
-
-            For i = 0 To FrameCount - 1
-                Frames(i).Init(ComponentCount)
-
-                Frames(i).Time = br.ReadSingle
-
-                For j = 0 To ComponentCount - 1
-
+                For i = 0 To ComponentCount - 1
                     c1 = br.ReadBytes(32)
-                    Frames(i).Moves(j).Component = c1
-                    Frames(i).Moves(j).ComponentName = BConv.BytesToStr(c1)
+                    ComponentNameList(i) = BConv.BytesToStr(c1)
+                    ComponentList(i) = BConv.StringTozstr32(ComponentNameList(i))
+                Next
 
-                    ' Each component stores 12 singles, three per column for four columns.
-                    ' WriteToRtm walks the same order, so both loops must change together. With
-                    ' its 32-byte name, one component record is 80 bytes.
-                    For l = 0 To 3
-                        For k = 0 To 2
-                            Frames(i).Moves(j).Transform.Transform(k, l) = br.ReadSingle
+                For i = 0 To FrameCount - 1
+                    Frames(i).Init(ComponentCount)
+
+                    Frames(i).Time = br.ReadSingle
+
+                    For j = 0 To ComponentCount - 1
+
+                        c1 = br.ReadBytes(32)
+                        Frames(i).Moves(j).Component = c1
+                        Frames(i).Moves(j).ComponentName = BConv.BytesToStr(c1)
+
+                        ' Each component stores 12 singles, three per column for four columns.
+                        ' WriteToRtm walks the same order, so both loops must change together. With
+                        ' its 32-byte name, one component record is 80 bytes.
+                        For l = 0 To 3
+                            For k = 0 To 2
+                                Frames(i).Moves(j).Transform.Transform(k, l) = br.ReadSingle
+                            Next
                         Next
                     Next
+                    ' remameComponent and deleteComponent use the ComponentNameList index directly on
+                    ' Moves, so every frame's moves are put in list order here.
+                    Frames(i).SortMoves(ComponentNameList)
                 Next
-                ' remameComponent and deleteComponent use the ComponentNameList index directly on
-                ' Moves, so every frame's moves are put in list order here.
-                Frames(i).SortMoves(ComponentNameList)
-            Next
-
-            fs.Close()
+            Finally
+                fs.Close()
+            End Try
         Else
             MsgBox("Error Class rtm.ReadFromRtm : Filename is null")
         End If
@@ -128,30 +130,33 @@ Public Class rtm
         If FileName <> "" Then
             Dim fi, l, s, t As Integer
             Dim bw As New BinaryWriter(File.Create(FileName))
-            bw.Write("TM_0101")
-            bw.Write(TotalMove.X)
-            bw.Write(TotalMove.Y)
-            bw.Write(TotalMove.Z)
-            bw.Write(FrameCount)
-            bw.Write(ComponentCount)
+            ' The file is released whether the write ends or fails.
+            Try
+                bw.Write("TM_0101")
+                bw.Write(TotalMove.X)
+                bw.Write(TotalMove.Y)
+                bw.Write(TotalMove.Z)
+                bw.Write(FrameCount)
+                bw.Write(ComponentCount)
 
-            For l = 0 To ComponentCount - 1
-                bw.Write(ComponentList(l))
-            Next
-
-            For fi = 0 To FrameCount - 1
-                bw.Write(Frames(fi).Time)
                 For l = 0 To ComponentCount - 1
-                    bw.Write(Frames(fi).Moves(l).Component)
-                    For s = 0 To 3
-                        For t = 0 To 2
-                            bw.Write(Frames(fi).Moves(l).Transform.Transform(t, s))
+                    bw.Write(ComponentList(l))
+                Next
+
+                For fi = 0 To FrameCount - 1
+                    bw.Write(Frames(fi).Time)
+                    For l = 0 To ComponentCount - 1
+                        bw.Write(Frames(fi).Moves(l).Component)
+                        For s = 0 To 3
+                            For t = 0 To 2
+                                bw.Write(Frames(fi).Moves(l).Transform.Transform(t, s))
+                            Next
                         Next
                     Next
                 Next
-            Next
-
-            bw.Close()
+            Finally
+                bw.Close()
+            End Try
 
             ' BinaryWriter.Write(String) puts a one-byte length prefix (7) before "TM_0101".
             ' Reopening without truncation and writing "R" at offset 0 replaces that byte, so the
@@ -312,6 +317,8 @@ Public Class rtm
             Frames(i) = newRtm.Frames(i - 1)
         Next
 
+        ' A new frame object: at the end the slot is still empty, elsewhere the old one moved on.
+        Frames(IndexTo) = New rtmFrame
         Frames(IndexTo).SetFrame(iRtm.Frames(indexFrom))
         Frames(IndexTo).SortMoves(ComponentNameList)
 

@@ -57,6 +57,8 @@ Public Class rtmFrame
       Dim offset As New Tcoords
       Dim index As Integer
       index = SelectComponent(Linking.CenterOn)
+      ' A centre component missing from this frame gives no offset.
+      If index = -1 Then Return offset
       Return Moves(index).Get2dOffset()
    End Function
    ''' <summary>
@@ -265,6 +267,8 @@ Public Class rtmFrame
       rotCds.Copy(GetTransform(ComponentName).GetRotation())
       ' Sets Translation
       GetTransform(ComponentName).SetTranslation(TCds)
+      Dim TranslationMT As New matrix3d
+      TranslationMT.SetTransform(GetTransform(ComponentName))
       ' Realigns Parent
       Rotate(ComponentName, rotCds, False, True, Linking)
       If LinkNode.children Is Nothing = False Then
@@ -273,6 +277,9 @@ Public Class rtmFrame
             If CancelChildrenTranslation = True Then
                CancelTranslation(LinkNode.children(cindex).ComponentName, Linking, True)
             Else
+               ' Rotate already carried the child from the translation to the new matrix; that
+               ' step is taken back so the child follows the change from the old matrix once.
+               ApplyRelativeTransform(LinkNode.children(cindex).ComponentName, GetTransform(ComponentName), TranslationMT, Linking)
                ApplyRelativeTransform(LinkNode.children(cindex).ComponentName, ComponentMT, GetTransform(ComponentName), Linking)
             End If
          Next
@@ -410,6 +417,7 @@ Public Class rtmFrame
       Dim RotOffset As Tcoords
       Dim ParentMat1 As New matrix3d
       Dim ParentMat2 As New matrix3d
+      Dim ParentMatNow As New matrix3d
       ParentMat1.Init()
       ParentMat2.Init()
       SRT1 = New Tcoords
@@ -455,8 +463,14 @@ Public Class rtmFrame
             SRTSubstraction.Copy(FrameMat2.GetScale())
             SRT1.Copy(FrameMat1.GetRotation())
             SRT2.Copy(FrameMat2.GetRotation())
-            RTNew.Copy(FrameMat1.GetTranslation())
-            RTOld.Copy(FrameMat2.GetTranslation())
+            ' The place of the pivot in the parent's axes, so that a turn about the pivot moves
+            ' nothing here.
+            RTNew.Copy(currentComponentLinkNode.pivot)
+            RTNew.Multiply(Frame1.Moves(iComp).Transform)
+            RTNew.Multiply(ParentMat1)
+            RTOld.Copy(currentComponentLinkNode.pivot)
+            RTOld.Multiply(Frame2.Moves(iComp).Transform)
+            RTOld.Multiply(ParentMat2)
             ScaleAverage.SetAverage(SRTOld, SRTSubstraction)
             TranslationAverage.SetAverage(RTNew, RTOld)
             ' Rotations
@@ -484,6 +498,26 @@ Public Class rtmFrame
             RotOffset.Y = CSng((axisSt2(1) - axisSt1(1)) / 360 * System.Math.PI)
             RotOffset.Z = CSng((axisSt2(2) - axisSt1(2)) / 360 * System.Math.PI)
             Rotate(Moves(iComp).ComponentName, RotOffset, False, True, Linking)
+            ' Then the scale against the parent goes to the average, and the pivot to the average
+            ' place, carried by the parent's matrix in this frame.
+            ParentMatNow.Init()
+            If currentComponentLinkNode.parent Is Nothing = False Then
+               ParentMatNow.SetTransform(GetTransform(currentComponentLinkNode.parent.ComponentName))
+            End If
+            FrameMat1.SetTransform(GetTransform(Moves(iComp).ComponentName))
+            FrameMat1.Multiply(ParentMatNow.GetInvert())
+            SRTOld.Copy(FrameMat1.GetScale())
+            ScaleAverage.X = ScaleAverage.X / SRTOld.X
+            ScaleAverage.Y = ScaleAverage.Y / SRTOld.Y
+            ScaleAverage.Z = ScaleAverage.Z / SRTOld.Z
+            ReScale(Moves(iComp).ComponentName, ScaleAverage, True, True, Linking)
+            TranslationAverage.Multiply(ParentMatNow)
+            RTNew.Copy(currentComponentLinkNode.pivot)
+            RTNew.Multiply(GetTransform(Moves(iComp).ComponentName))
+            TranslationAverage.X = TranslationAverage.X - RTNew.X
+            TranslationAverage.Y = TranslationAverage.Y - RTNew.Y
+            TranslationAverage.Z = TranslationAverage.Z - RTNew.Z
+            Translate(Moves(iComp).ComponentName, TranslationAverage, True, Linking)
             If (currentComponentLinkNode.ComponentName = "bricho") Then
                axisSt3Rang = 0
             End If

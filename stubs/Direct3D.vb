@@ -28,6 +28,9 @@ Namespace Microsoft.DirectX.Direct3D
         MaxAnisotropy
     End Enum
     Public Enum TextureFilter
+        None
+        Point
+        Linear
         Anisotropic
     End Enum
     Public Enum Filter
@@ -155,7 +158,10 @@ Namespace Microsoft.DirectX.Direct3D
         Public Sub New(ByVal adapter As Integer, ByVal type As DeviceType, ByVal renderWindow As Control, ByVal flags As CreateFlags, ByVal parameters As PresentParameters)
         End Sub
 
+        Private disposed As Boolean
+
         Public Sub Clear(ByVal flags As ClearFlags, ByVal color As Color, ByVal zdepth As Single, ByVal stencil As Integer)
+            If disposed Then Throw New ObjectDisposedException("Device")
         End Sub
         Public Sub BeginScene()
         End Sub
@@ -173,6 +179,7 @@ Namespace Microsoft.DirectX.Direct3D
         Public Sub DrawPrimitives(ByVal primitiveType As PrimitiveType, ByVal startVertex As Integer, ByVal primitiveCount As Integer)
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
+            disposed = True
         End Sub
     End Class
 
@@ -207,12 +214,17 @@ Namespace Microsoft.DirectX.Direct3D
 
     Public NotInheritable Class TextureLoader
         Public Shared Function FromStream(ByVal device As Device, ByVal stream As IO.Stream) As Texture
-            Return New Texture(New Bitmap(stream))
+            ' The texture keeps its own copy, so the stream may be closed afterwards.
+            Using image As Image = Image.FromStream(stream)
+                Return New Texture(New Bitmap(image))
+            End Using
         End Function
         Public Shared Function FromFile(ByVal device As Device, ByVal srcFile As String, ByVal width As Integer, ByVal height As Integer, ByVal mipLevels As Integer,
                                         ByVal usage As Usage, ByVal format As Format, ByVal pool As Pool, ByVal filter As Filter, ByVal mipFilter As Filter, ByVal colorKey As Integer) As Texture
             ' Read through a stream: libgdiplus does not map the backslashes of a model's texture path.
-            Return FromStream(device, IO.File.OpenRead(srcFile))
+            Using stream As IO.Stream = IO.File.OpenRead(srcFile)
+                Return FromStream(device, stream)
+            End Using
         End Function
     End Class
 

@@ -44,6 +44,11 @@ Public Class LinkProfilesTests
             Assert.Equal(New String() {"body", "hand"}, back.Components)
             Assert.Equal("second", back.Profiles.Single().ProfileName)
             Assert.Equal("body", back.Profiles(0).GetComponentNode("hand").parent.ComponentName)
+            ' Deleting a root makes its children roots, and a copy of the profile keeps them.
+            back.deleteComponent("body")
+            back.AddProfile("third", 0)
+            back.DisplayTree(1, tree, False)
+            Assert.Equal("hand", tree.Nodes.Cast(Of TreeNode).Single().Text)
             Assert.Empty(d.Texts)
         End Using
     End Sub

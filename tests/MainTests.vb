@@ -138,6 +138,16 @@ Public Class MainTests
             Assert.EndsWith(file, f.Text)
             Assert.Equal(3, CType(Fld(f, "ListBoxTextures"), ListBox).Items.Count)
         Next
+        ' A model of points only has no texture to show: the open fails and leaves the preview unlocked.
+        Dim points As New TestLod
+        points.AddVertex(0, 0, 0)
+        Using a As New DialogCatcher("Open")
+            CType(Fld(f, "OpenFileDialogP3d"), OpenFileDialog).FileName = WriteModel(dir, "points.p3d", points)
+            Run(f, "CallOpenP3d")
+            Assert.Contains(a.Texts, Function(t) t.Contains("Error Main.Open"))
+        End Using
+        Dim forms As Object = GetType(Main).Assembly.GetType("P3dUnwrap.My.MyProject").GetProperty("Forms", Flags Or BindingFlags.Static).GetValue(Nothing)
+        Assert.False(CType(forms.GetType().GetProperty("Preview", Flags).GetValue(forms), Preview).LockRender)
         Close(f)
     End Sub
 

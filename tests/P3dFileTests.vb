@@ -9,7 +9,10 @@ Public Class P3dFileTests
     <Fact>
     Public Sub OpensTwoLodModel()
         ' Names are ANSI bytes from Windows tools: b.jpg's "b" becomes 0xE9, an e with an acute accent.
-        Dim bytes() As Byte = MlodBytes(TwoLods())
+        Dim lods() As TestLod = TwoLods()
+        ' A point that no face uses, as memory lods hold.
+        lods(1).AddVertex(5, 5, 5)
+        Dim bytes() As Byte = MlodBytes(lods)
         bytes(IndexOf(bytes, Text.Encoding.ASCII.GetBytes("data\b.jpg")) + 5) = &HE9
         Dim dir As String = TempDir()
         Dim file As String = Path.Combine(dir, "m.p3d")
@@ -25,6 +28,8 @@ Public Class P3dFileTests
         Assert.Equal(New String() {"1", "2"}, model.Maps(0).lods.Select(Function(l) l.StrResolution))
         Assert.Equal(New String() {"1"}, model.Maps(2).lods.Select(Function(l) l.StrResolution))
         Assert.Single(model.Maps(2).lods(0).GetLodMap("<unmapped>").faces)
+        model.Lods(1).Vertice(3).SetSelect(True)
+        Assert.True(model.Lods(1).Vertice(3).selected)
 
         model.WriteToFile(Path.Combine(dir, "s.p3d"))
         Assert.Equal(bytes, IO.File.ReadAllBytes(Path.Combine(dir, "s.p3d")))

@@ -69,6 +69,12 @@ Public Class RenderTests
             pv.CallRender(True)
             vb = CType(Member(Member(pv, "render"), "D3D_Vertice"), VertexBuffer())
             Assert.Equal(0.75F, Verts(vb(0))(0).Tu)
+            ' The orthographic view keeps the picture's proportions.
+            Dim pic As Control = CType(Member(pv, "Render2"), Control)
+            CType(Member(pv, "render"), p3dRender).D3D_Settings.FOV = 0
+            pv.CallRender(False)
+            Dim proj As Microsoft.DirectX.Matrix = CType(Member(Member(pv, "render"), "D3D_Device"), Device).Transform.Projection
+            Assert.Equal(pic.Width / pic.Height, proj.M22 / proj.M11, 3)
             Assert.Empty(d.Texts)
         End Using
     End Sub
@@ -125,6 +131,13 @@ Public Class RenderTests
             ' The JPG texture, named data\b.jpg in the model, is loaded at its pixel size.
             Assert.Equal(New Size(8, 4), CType(Member(display, "m_Textures"), Texture())(1).Bitmap.Size)
             display.Render(settings)
+            ' Wireframe is drawn as wireframe, and the orthographic view keeps the box's 2:1.
+            settings.FillMode = FillMode.WireFrame
+            settings.FOV = 0
+            display.Render(settings)
+            Dim dev As Device = CType(Member(display, "m_Device"), Device)
+            Assert.Equal(FillMode.WireFrame, dev.RenderState.FillMode)
+            Assert.Equal(2.0F, dev.Transform.Projection.M22 / dev.Transform.Projection.M11, 3)
             Dim vb() As VertexBuffer = CType(Member(display, "m_Vertices"), VertexBuffer())
             ' The quad becomes triangles 0,1,2 and 0,2,3.
             Assert.Equal("0,0,0:0.1,0.1 1,0,0:0.5,0.1 1,1,0:0.5,0.5 0,0,0:0.1,0.1 1,1,0:0.5,0.5 0,1,0:0.1,0.5", Show(Verts(vb(0))))
@@ -143,9 +156,16 @@ Public Class RenderTests
             Dim r As New p3dRender2
             r.m_Rsettings.pic3d = pic
             Assert.True(r.InitDevice())
+            ' Nothing to draw before a lod is loaded.
+            r.Render()
             r.LoadTextures(maps.GetBitmaps())
             r.LoadP3dLod(lod)
+            ' Buffers are built again over empty buckets.
+            r.ReloadVertexBuffers()
+            r.m_Rsettings.FOV = 0
             r.Render()
+            Dim proj As Microsoft.DirectX.Matrix = CType(Member(r, "m_Device"), Device).Transform.Projection
+            Assert.Equal(2.0F, proj.M22 / proj.M11, 3)
             Dim tmaps() As p3dRender2.Tmap = CType(Member(r, "m_Maps"), p3dRender2.Tmap())
             ' Unselected visible polygons go to bucket 1, selected ones to bucket 0.
             Dim quad() As VertexBuffer = CType(Member(tmaps(0), "m_VertexBuffer"), VertexBuffer())
@@ -153,6 +173,9 @@ Public Class RenderTests
             Dim tri() As VertexBuffer = CType(Member(tmaps(1), "m_VertexBuffer"), VertexBuffer())
             Assert.Equal("2,0,0:0.6,0.6 3,0,0:0.9,0.6 2,1,0:0.6,0.9", Show(Verts(tri(0))))
             Assert.Null(tri(1))
+            ' A cleared device is not drawn with.
+            r.ClearDevice()
+            r.Render()
             Assert.Empty(d.Texts)
         End Using
     End Sub

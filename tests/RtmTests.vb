@@ -76,6 +76,10 @@ Public Class RtmTests
             Assert.Equal("1.000 2.000 3.000", Moved(anim.Frames(2).Moves(1).Transform, 0, 0, 0))
             anim.DeleteFrame(1, True, True)
             AssertTimesAndOrder(anim)
+            ' A frame inserted after the last one is appended.
+            anim.InsertFrame(other, 0, anim.FrameCount, False, False)
+            Assert.Equal("0.000 2.000 2.000", Moved(anim.Frames(anim.FrameCount - 1).Moves(1).Transform, 0, 0, 0))
+            anim.DeleteFrame(anim.FrameCount - 1, False, False)
             ' The frames after a deleted one keep their own gaps (.2 .3 .4 over .9).
             Dim uneven As rtm = MakeRtm(New String() {"head"}, New Single() {0, 0.1F, 0.3F, 0.6F, 1})
             uneven.DeleteFrame(0, True, True)
@@ -132,6 +136,13 @@ Public Class RtmTests
             anim.Frames(1).Setnull()
             anim.ReScale("arm", Pt(2, 2, 2), False, True, prof, frames.SelectedIndices)
             Assert.Equal("3.000 0.000 0.000", Moved(arm.Transform, 2, 0, 0))
+            ' Cancelling the body's translation leaves the arm where it sits on the body.
+            For Each m As rtmFrameMove In anim.Frames(1).Moves
+                m.Transform.SetRotation(Pt(0, 0, CSng(Math.PI / 2)))
+                m.Transform.addOffset(Pt(2, 0, 0))
+            Next
+            anim.CancelTranslation("body", prof, False, frames.SelectedIndices)
+            Assert.Equal("2.000 1.000 0.000", Moved(arm.Transform, 1, 0, 0))
 
             ' A generated frame sits halfway in time and turns halfway.
             anim.Frames(1).Setnull()
@@ -139,6 +150,15 @@ Public Class RtmTests
             anim.GenerateFrame(0, prof)
             Assert.Equal(0.25F, anim.Frames(1).Time)
             Assert.Equal(20.0, anim.Frames(1).Moves(1).Transform.GetRotation().Z * 180 / Math.PI, 3)
+            ' Between a body at rest and one three times as big and 4 along X, it is twice as big
+            ' and 2 along X.
+            Dim grow As rtm = MakeRtm(New String() {"body", "arm"}, New Single() {0, 1})
+            grow.Frames(0).Setnull()
+            grow.Frames(1).Setnull()
+            grow.Frames(1).Moves(0).Transform.SetScale(Pt(3, 3, 3))
+            grow.Frames(1).Moves(0).Transform.addOffset(Pt(4, 0, 0))
+            grow.GenerateFrame(0, prof)
+            Assert.Equal("4.000 0.000 0.000", Moved(grow.Frames(1).Moves(0).Transform, 1, 0, 0))
             ' A root's move copied from another frame takes its child along.
             anim.Frames(2).Moves(0).Transform.SetTranslation(Pt(5, 0, 0))
             anim.Frames(0).CopyComponentMove("body", anim.Frames(2), prof, False)
