@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports P3dUnwrap
 
 ''' <summary>
-''' The main window's jobs, driven through the procedures its menus, keys and mouse handlers call.
+''' The main window's features, driven through the procedures its menus, keys and mouse handlers call.
 ''' </summary>
 Public Class MainTests
     Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic

@@ -2,8 +2,9 @@ Imports Microsoft.DirectX.Direct3D
 Imports P3dUnwrap
 
 ''' <summary>
-''' The 3D preview (job 16) and the other renderers (job 22), through the Direct3D stand-in: its
-''' vertex buffers hand out their arrays on Lock, so the tests read what the renderers wrote.
+''' The 3D preview and the other renderers, d3dDisplay and p3dRender2, through the Direct3D
+''' stand-in: its vertex buffers hand out their arrays on Lock, so the tests read what the
+''' renderers wrote.
 ''' </summary>
 Public Class RenderTests
     Private Const Any As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
