@@ -533,7 +533,7 @@ Partial Public Class Main
 
         Dim oldDir As String = Me.Dir
 
-        If FolderBrowserDialog1.ShowDialog() = MsgBoxResult.Ok Then
+        If FolderBrowserDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
 
             'par defaut les tex sont sous ce repertoire
             Dir = FolderBrowserDialog1.SelectedPath
@@ -593,7 +593,7 @@ Partial Public Class Main
         Dim nLod As Integer
 
         Try
-            If OpenFileDialogP3d.ShowDialog() = MsgBoxResult.Ok Then
+            If OpenFileDialogP3d.ShowDialog() = Windows.Forms.DialogResult.OK Then
 
                 ' CallCloseP3d offers to save the current model. False means the user cancelled,
                 ' and the open is dropped.
@@ -673,7 +673,7 @@ Partial Public Class Main
 
         Try
 
-            If SaveFileDialogP3d.ShowDialog() = MsgBoxResult.Ok Then
+            If SaveFileDialogP3d.ShowDialog() = Windows.Forms.DialogResult.OK Then
 
                 modelFileName = SaveFileDialogP3d.FileName
                 model.WriteToFile(modelFileName)
@@ -696,10 +696,9 @@ Partial Public Class Main
 
         If Not model Is Nothing Then
             If Not Saved Then
-                Dim r As Object
-                ' OkCancel (1) Or AbortRetryIgnore (2) gives 3, which is the Yes/No/Cancel button
-                ' set. Yes saves first, No closes without saving, and only Cancel returns False.
-                r = MsgBox("P3d is not saved. Save now ?", MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, Nothing)
+                Dim r As MsgBoxResult
+                ' Yes saves first, No closes without saving, and only Cancel returns False.
+                r = MsgBox("P3d is not saved. Save now ?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, Nothing)
                 If r = MsgBoxResult.Yes Then
 
                     CallSaveP3d()
@@ -719,7 +718,7 @@ Partial Public Class Main
 
     Private Sub CallExportMap(ByVal All As Boolean)
 
-        If SaveMapDialog.ShowDialog() = MsgBoxResult.Ok Then
+        If SaveMapDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
 
             ' The image has the pixel size of the selected texture, so UV 0..1 covers it exactly.
             Dim faceMap As New Bitmap(maps.selectedPaa().GetBitmap.Width, maps.selectedPaa().GetBitmap.Height, Imaging.PixelFormat.Format32bppArgb)

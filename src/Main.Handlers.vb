@@ -206,11 +206,7 @@ Partial Public Class Main
     ''' </summary>
     Private Sub ButtonColorClick(ByRef sender As Object, ByRef Pn As Pen, ByVal invalidate As Boolean)
         ColorDialog1.Color = sender.BackColor
-        Dim result As Object
-        result = ColorDialog1.ShowDialog()
-        ' ShowDialog returns a DialogResult. This comparison works because DialogResult.OK and
-        ' MsgBoxResult.Ok both have the value 1.
-        If result = MsgBoxResult.Ok Then
+        If ColorDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Pn.Color = ColorDialog1.Color
             sender.BackColor = ColorDialog1.Color
             If invalidate Then PictureBox1.Invalidate()

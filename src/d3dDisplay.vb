@@ -177,14 +177,14 @@ Partial Public Class d3dDisplay
                        GetType(CustomVertex.PositionNormalTextured), _
                            P3d.iTextureListVertexCount(k) * 3, _
                            m_Device, _
-                           CType(0, Usage), _
+                           Usage.None, _
                            CustomVertex.PositionNormalTextured.Format, _
                            Pool.Default)
 
 
                 ' Each buffer stays locked while all polygons are written into its array, and
                 ' is unlocked only after the polygon loop.
-                v(k) = CType(m_Vertices(k).Lock(0, CType(0, LockFlags)), CustomVertex.PositionNormalTextured())
+                v(k) = CType(m_Vertices(k).Lock(0, LockFlags.None), CustomVertex.PositionNormalTextured())
                 m_VerticesCount(k) = P3d.iTextureListVertexCount(k) * 3
                 counters(k) = 0
 
@@ -292,7 +292,7 @@ Partial Public Class d3dDisplay
                                 bmp.Dispose()
                                 m_TexturesAlphaDepth(i) = Paa.MipMaps(0).AlphaDepth
                             Case "jpg", "jpeg"
-                                m_Textures(i) = TextureLoader.FromFile(m_Device, path, 0, 0, 1, CType(0, Usage), Direct3D.Format.A8B8G8R8, Pool.Default, Direct3D.Filter.None, Direct3D.Filter.None, &HFFFF)
+                                m_Textures(i) = TextureLoader.FromFile(m_Device, path, 0, 0, 1, Usage.None, Direct3D.Format.A8B8G8R8, Pool.Default, Direct3D.Filter.None, Direct3D.Filter.None, &HFFFF)
                                 m_TexturesAlphaDepth(i) = 0
                         End Select
                     Catch ex As Exception

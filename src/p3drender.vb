@@ -240,8 +240,8 @@ Partial Public Class p3dRender
                     'alles ausloeschen, neu aufbauen...
                     .Clear(ClearFlags.Target Or ClearFlags.ZBuffer, Color.Gray, 1, 0)
                     .BeginScene()
-                    .SetSamplerState(0, SamplerStageStates.MinFilter, 3)
-                    .SetSamplerState(0, SamplerStageStates.MipFilter, 2)
+                    .SetSamplerState(0, SamplerStageStates.MinFilter, TextureFilter.Anisotropic)
+                    .SetSamplerState(0, SamplerStageStates.MipFilter, TextureFilter.Linear)
                     .SetSamplerState(0, SamplerStageStates.MaxAnisotropy, 50)
                     .SetSamplerState(0, SamplerStageStates.MagFilter, 5)
                     .RenderState.FillMode = D3D_Settings.FillMode

@@ -90,10 +90,10 @@ Partial Public Class p3dRender2
                 ' face-count test.
                 If tmp_PolyFaceCount(i) > 0 Then
                     m_VertexBuffer(i) = New Microsoft.DirectX.Direct3D.VertexBuffer(GetType(Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalTextured), tmp_PolyFaceCount(i) * 3, _
-                device, 0, Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalTextured.Format, Microsoft.DirectX.Direct3D.Pool.Default)
+                device, Microsoft.DirectX.Direct3D.Usage.None, Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalTextured.Format, Microsoft.DirectX.Direct3D.Pool.Default)
 
                     Dim VertexArray() As Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalTextured
-                    VertexArray = m_VertexBuffer(i).Lock(0, CType(Nothing, Microsoft.DirectX.Direct3D.LockFlags))
+                    VertexArray = m_VertexBuffer(i).Lock(0, Microsoft.DirectX.Direct3D.LockFlags.None)
 
                     Dim VertexArrayPtr As Integer = 0
                     For Each poly As P3dUnwrap.p3dPolygon In tmp_Poly(i)
@@ -347,7 +347,7 @@ Partial Public Class p3dRender2
                   0)
 
                 m_Device.BeginScene()
-                m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MinFilter, 3)
+                m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MinFilter, Direct3D.TextureFilter.Anisotropic)
                 m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MaxAnisotropy, 50)
                 m_Device.SetSamplerState(0, Direct3D.SamplerStageStates.MagFilter, 5)
 
