@@ -131,7 +131,7 @@ Public Class LinkProfile
     End Sub
     Public Sub WriteIni(ByVal ini As IniReader, ByVal indexProfile As Integer)
         Dim i, ComponentCount As Integer
-        Dim ParentName, CompName As String
+        Dim CompName As String
         Dim tempx, tempy, tempz As Integer
         ini.Write("general", "profile" & CStr(indexProfile) & "name", ProfileName)
         ComponentCount = Links.Length
@@ -193,9 +193,9 @@ Public Class LinkProfile
     End Sub
 
     Public Sub deleteComponent(ByVal CompName As String)
-        Dim CompIndex, i, j As Integer
-        Dim Comp, Parent As LinkNode
-        Dim Oldsize, NewSize As Integer
+        Dim CompIndex, i As Integer
+        Dim Comp As LinkNode
+        Dim Oldsize As Integer
         CompIndex = GetComponentIndex(CompName)
         If CompIndex <> -1 Then
             Comp = Links(CompIndex)
@@ -493,7 +493,7 @@ Public Class LinkProfiles
 
         Dim i, j As Integer
         Dim found As Boolean
-        Dim Oldsize, NewSize As Integer
+        Dim Oldsize As Integer
 
         Oldsize = Components.Length
         found = False

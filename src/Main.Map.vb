@@ -246,7 +246,7 @@ Partial Public Class Main
         If startAngle > endAngle Then
             ' Adds 360 so the sweep stays positive, e.g. start 300 and end 30 give a 90 degree
             ' sweep.
-            endAngle = -1 * (startAngle - endAngle - CSng(360))
+            endAngle = -1 * (startAngle - endAngle - 360)
         Else
             endAngle = -1 * (startAngle - endAngle)
         End If

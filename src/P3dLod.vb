@@ -431,7 +431,6 @@ Public Class P3dLod
         Dim move As rtmFrameMove
         Dim strComponent As String
         For i = 0 To anim.Moves.Length - 1
-            move = New rtmFrameMove
             move = anim.Moves(i)
             strComponent = move.ComponentName.ToLower
             Dim boolFoundTag As Boolean = False

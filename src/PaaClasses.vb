@@ -37,7 +37,7 @@ Public Class PaaTag
         Dim s As String = ""
         Dim i As Integer = 0
         For i = 7 To 0 Step -1
-            s = s & Chr(CInt(name(i)))
+            s = s & Chr(name(i))
         Next
         Return s
     End Function

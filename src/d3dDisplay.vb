@@ -158,7 +158,7 @@ Partial Public Class d3dDisplay
     Public Sub CreateVertexBuffer(ByVal P3d As P3dLod)
         ' Declared outside the Try so that the error message can report the polygon index
         ' reached.
-        Dim i As Integer = Nothing
+        Dim i As Integer
         Dim k As Integer
         Dim j As Integer
         Try
@@ -198,7 +198,7 @@ Partial Public Class d3dDisplay
                 v2(j) = New Tcoords
                 v3(j) = New Tcoords
             Next j
-            Dim Polygon As New p3dPolygon
+            Dim Polygon As p3dPolygon
             Dim p2 As Integer
 
             For i = 0 To CInt(P3d.iPolygonCount - 1)

@@ -32,8 +32,8 @@ Public Class matrix3d ' Actually a 3x4 Matrix
       Dim RowsIndex As Integer = 0
       Dim ColumnsIndex As Integer = 0
       Dim NewTransform(2, 3) As Single
-      Dim OldMatrix(,) As Single = New Single(2, 3) {}
-      Dim NewMatrix(,) As Single = New Single(2, 3) {}
+      Dim OldMatrix(,) As Single
+      Dim NewMatrix(,) As Single
       OldMatrix = Mat.Transform
       NewMatrix = Transform
       For RowsIndex = 0 To 2
@@ -211,7 +211,7 @@ Public Class matrix3d ' Actually a 3x4 Matrix
       Dim YAngleCos() As Single
       Dim XAngle() As Single
       Dim ZAngle() As Single
-      Dim BestDelta As Object
+      Dim BestDelta As Single
       Dim curAngle As Single
       Dim Pi As Single
       Dim oIndex As Integer

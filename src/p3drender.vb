@@ -75,9 +75,9 @@ Partial Public Class p3dRender
     Private Sub D3D_InitMatrices()
         Try
             With D3D_Settings
-                Dim m As Object = New Matrix
+                Dim m As Matrix
                 ' A zero-height picture box gives an infinite ratio rather than an exception.
-                Dim ratio As Double = CDbl(.pic3d.Width) / .pic3d.Height
+                Dim ratio As Double = .pic3d.Width / .pic3d.Height
 
                 If .FOV = 1 Then
                     m = Matrix.RotationY(.angleY)

@@ -663,9 +663,6 @@ Public Class rtm
         ' 0 then X 10 gives TotalMove.X 10, and a frame at Time 0.5 is shifted by -5. Y is never
         ' carried.
         If TotalMove.IsNull Then
-            offset = New Tcoords
-            FrameMove = New Tcoords
-
             offset = Frames(0).Get2Doffset(Linking)
             FrameMove = Frames(FrameCount - 1).Get2Doffset(Linking)
             TotalMove.X = FrameMove.X - offset.X

@@ -123,7 +123,7 @@ Public Class rtmFrame
    End Sub
    Public Function GetPivot(ByVal ComponentName As String, ByVal Linking As LinkProfile) As Tcoords
       ' Returns the component pivot in worldspace
-      Dim NodeLink As New LinkNode
+      Dim NodeLink As LinkNode
       NodeLink = Linking.GetComponentNode(ComponentName)
       Dim pivot As New Tcoords
       pivot.Copy(NodeLink.pivot)
@@ -157,7 +157,7 @@ Public Class rtmFrame
    End Function
    Public Sub ApplyRelativeTransform(ByVal componentName As String, ByVal OldMove As matrix3d, ByVal NewMove As matrix3d, ByVal Linking As LinkProfile)
       ' Passes to a Newmove instead of the OldMove ( informations are useful for children moves )
-      Dim NodeLink As New LinkNode
+      Dim NodeLink As LinkNode
       NodeLink = Linking.GetComponentNode(componentName)
       Dim NMoveIndex As Integer = SelectComponent(componentName)
       Moves(NMoveIndex).ApplyRelativeTransform(OldMove, NewMove)
@@ -177,7 +177,7 @@ Public Class rtmFrame
       ComponentMT.SetTransform(GetTransform(ComponentName))
       Dim ParentMT As New matrix3d
       ParentMT.Init()
-      Dim NodeLink As New LinkNode
+      Dim NodeLink As LinkNode
       Dim compindex As Integer = Linking.GetComponentIndex(ComponentName)
       NodeLink = Linking.Links(compindex).parent
       If NodeLink Is Nothing = False Then
@@ -188,7 +188,7 @@ Public Class rtmFrame
       ' updated matrix.
       ApplyRelativeTransform(ComponentName, ComponentMT, ParentMT, Linking)
       If ResetChildren = True Then
-         Dim NoLink As New LinkNode
+         Dim NoLink As LinkNode
          NoLink = Linking.GetComponentNode(ComponentName)
          If NoLink.children Is Nothing = False Then
             Dim cindex As Integer
@@ -207,7 +207,7 @@ Public Class rtmFrame
       CopiedParentMT.Init()
       Dim ComponentMt As New matrix3d
       Dim CopiedComponentMt As New matrix3d
-      Dim nodelink As New LinkNode
+      Dim nodelink As LinkNode
       Dim cindex As Integer
       Dim ParentName As String
       Dim ChildName As String
@@ -229,7 +229,6 @@ Public Class rtmFrame
       ComponentIndex = SelectComponent(ComponentName)
       Moves(ComponentIndex).Copyrelative(ParentMT, CopiedParentMT, CopiedComponentMt)
       If nodelink.children Is Nothing = False Then
-         NewParentMt = New matrix3d
          NewParentMt = GetTransform(ComponentName)
          For cindex = 0 To nodelink.children.Length - 1
             ChildName = nodelink.children(cindex).ComponentName
@@ -251,7 +250,7 @@ Public Class rtmFrame
       Dim pivot As New Tcoords
       Dim CenterPivot As New Tcoords
       pivot.Copy(GetPivot(ComponentName, Linking))
-      Dim LinkNode As New LinkNode
+      Dim LinkNode As LinkNode
       LinkNode = Linking.GetComponentNode(ComponentName)
       CenterPivot.Copy(LinkNode.pivot)
       Dim TCds As New Tcoords
@@ -304,7 +303,7 @@ Public Class rtmFrame
       End If
       SetTransform(ComponentName, RelativeComponentMt)
       ' Translates children
-      Dim NodeLink As New LinkNode
+      Dim NodeLink As LinkNode
       NodeLink = Linking.GetComponentNode(ComponentName)
       If NodeLink.children Is Nothing = False Then
          Dim cindex As Integer
@@ -314,7 +313,7 @@ Public Class rtmFrame
       End If
    End Sub
    Public Sub ReScale(ByVal ComponentName As String, ByVal Coords As Tcoords, ByVal AbsoluteAxis As Boolean, ByVal RescaleChildren As Boolean, ByVal Linking As LinkProfile)
-      Dim linknode As New LinkNode
+      Dim linknode As LinkNode
       linknode = Linking.GetComponentNode(ComponentName)
       Dim ScaleMat As New matrix3d
       Dim PivotMat As New matrix3d
@@ -354,9 +353,9 @@ Public Class rtmFrame
    End Sub
    Public Sub Rotate(ByVal ComponentName As String, ByVal Coords As Tcoords, ByVal AbsolutePivot As Boolean, ByVal AbsoluteAxis As Boolean, ByVal Linking As LinkProfile)
       ' Rotates a component and moves his children
-      Dim LinkComponent As New LinkNode
+      Dim LinkComponent As LinkNode
       LinkComponent = Linking.GetComponentNode(ComponentName)
-      Dim LinkParent As New LinkNode
+      Dim LinkParent As LinkNode
       If LinkComponent.parent Is Nothing Then
          LinkParent = LinkComponent
       Else
@@ -409,7 +408,7 @@ Public Class rtmFrame
    Public Sub Generate(ByVal Frame1 As rtmFrame, ByVal Frame2 As rtmFrame, ByVal Linking As LinkProfile)
       'Computes a rtmFrameMove containing transform-relatives componentMove's and ScaleMoves.
       Dim iComp As Integer
-      Dim currentComponentLinkNode As New LinkNode
+      Dim currentComponentLinkNode As LinkNode
       Dim FrameMat1 As New matrix3d
       Dim FrameMat2 As New matrix3d
       Dim SRT1 As Tcoords
