@@ -59,7 +59,7 @@ Public Class BinMouse
 
         Public Event MouseMoveDelta(ByVal DeltaX As Int32, ByVal DeltaY As Int32)
 
-        Private Phone As _deviceNotifyProp
+        Private Device As _deviceNotifyProp
         Private Structure _deviceNotifyProp
             Public DeviceHandle As IntPtr
             Public NotifyHandle As IntPtr
@@ -74,18 +74,18 @@ Public Class BinMouse
         End Sub
 
         Protected Overrides Sub Finalize()
-            If Phone.IsConnected = True Then Disconnect()
+            If Device.IsConnected = True Then Disconnect()
             MyBase.Finalize()
         End Sub
 
         Public ReadOnly Property IsConnected() As Boolean
             Get
-                Return Phone.IsConnected
+                Return Device.IsConnected
             End Get
         End Property
 
         Public Sub Connect()
-            If Phone.IsConnected = True Then Throw New Exception("MsMouse cannot reconnect.")
+            If Device.IsConnected = True Then Throw New Exception("MsMouse cannot reconnect.")
 
             ' Share mode 0 asks for exclusive access, and disposition 3 is OPEN_EXISTING, so the
             ' device must already exist. No flags: the run loop reads synchronously, without an
@@ -96,8 +96,8 @@ Public Class BinMouse
             If Phandle <= 0 Then
                 Throw New Exception("Unable to reserve interrupts.")
             Else
-                Phone.DeviceHandle = New IntPtr(Phandle)
-                Phone.IsConnected = True
+                Device.DeviceHandle = New IntPtr(Phandle)
+                Device.IsConnected = True
                 Runloop()
             End If
         End Sub
@@ -105,8 +105,8 @@ Public Class BinMouse
         Public Sub Disconnect()
             ' The flags are cleared before CloseHandle, so even a failed close leaves the object
             ' marked disconnected, and the run loop ends after its current read.
-            If Phone.IsConnected = True Then
-                Me.Phone.IsConnected = False
+            If Device.IsConnected = True Then
+                Me.Device.IsConnected = False
                 StopRunloop()
             Else
                 Throw New Exception("MsMouse cannot disconnect unconnected device.")
@@ -115,19 +115,19 @@ Public Class BinMouse
             If CloseHandle(Phandle) = 0 Then
                 Throw New Exception("Unable to release I/O reservation.")
             End If
-            Phone.DeviceHandle = IntPtr.Zero
+            Device.DeviceHandle = IntPtr.Zero
         End Sub
 
         Private Sub Runloop()
             If Phandle = 0 Then
-                Me.Phone.IsConnected = False
+                Me.Device.IsConnected = False
             Else
-                Phone.IsUp = True
+                Device.IsUp = True
                 ' Six-byte unmanaged buffer, reused for every read and freed once the loop ends.
                 Dim ptCSR As System.IntPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(&H6)
                 Dim dwBytesRead As Integer
 
-                Do While Phone.IsUp = True
+                Do While Device.IsUp = True
                     ' Only dwBytesRead is used to judge the read. Counts other than 6 are ignored.
                     ReadFile(Phandle, ptCSR, &H6, dwBytesRead, IntPtr.Zero)
                     Select Case dwBytesRead
@@ -149,7 +149,7 @@ Public Class BinMouse
         End Sub
 
         Private Sub StopRunloop()
-            Phone.IsUp = False
+            Device.IsUp = False
         End Sub
 
     End Class

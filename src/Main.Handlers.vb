@@ -5,7 +5,7 @@ Partial Public Class Main
 
 #Region " Handles "
 
-#Region " Toobar "
+#Region " Toolbar "
 
     Private Sub ToolStripFileOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripFileOpen.Click
         Call CallOpenP3d()

@@ -356,7 +356,7 @@ Partial Public Class p3dRender
     End Sub
     Private Sub LoadPolygon(ByRef poly As p3dPolygon)
         Try
-            Dim iHotspot As Integer = poly.GetidHS()
+            Dim idHS As Integer = poly.GetidHS()
             Dim iTexture As Integer = 0
             For iTex As Integer = 0 To p3d_Textures.Length - 1
                 ' A polygon whose texture name matches nothing falls into texture 0. If names
@@ -368,12 +368,12 @@ Partial Public Class p3dRender
             ' the polygon. With CounterClockwise culling, this decides which side is drawn. A quad
             ' becomes triangles 2,1,0 and 3,2,0, sharing the edge 2-0.
             For i As Integer = 2 To 0 Step -1
-                LoadVertex(p3d_Vertice(iTexture)(iHotspot), poly.Vertice(i))
+                LoadVertex(p3d_Vertice(iTexture)(idHS), poly.Vertice(i))
             Next
             If poly.iVertexCount = 4 Then
-                LoadVertex(p3d_Vertice(iTexture)(iHotspot), poly.Vertice(3))
-                LoadVertex(p3d_Vertice(iTexture)(iHotspot), poly.Vertice(2))
-                LoadVertex(p3d_Vertice(iTexture)(iHotspot), poly.Vertice(0))
+                LoadVertex(p3d_Vertice(iTexture)(idHS), poly.Vertice(3))
+                LoadVertex(p3d_Vertice(iTexture)(idHS), poly.Vertice(2))
+                LoadVertex(p3d_Vertice(iTexture)(idHS), poly.Vertice(0))
             End If
         Catch ex As Exception
             MsgBox("Error P3dRender.LoadPolygon: " & ex.Message, MsgBoxStyle.Critical, "Error...")
