@@ -5,14 +5,9 @@ Partial Public Class Main
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        ' The check is needed because components stays Nothing when the designer adds no
-        ' container-owned components. Managed cleanup runs only on an explicit Dispose, never from
-        ' the finalizer path.
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If
-        ' The base call sits outside the If so it runs on both the disposing and the finalizer
-        ' path. Moving it inside would skip the base cleanup on finalization.
         MyBase.Dispose(disposing)
     End Sub
 
@@ -48,15 +43,8 @@ Partial Public Class Main
     Private modelFileName As String
     Private selectedLod As P3dLod
     Private selectedMap As P3dLodMap
-    ''' <summary>
-    ''' Integer defaults to 0, so this index is 0 until it is assigned.
-    ''' </summary>
     Private bgLodIndex As Integer 'index of the p3d lod that is drawn in the background. Only one lod is selectable at a time
     Private Dir As String 'directory of model
-    ''' <summary>
-    ''' Boolean defaults to False, so a newly constructed form counts as unsaved until code sets
-    ''' this.
-    ''' </summary>
     Private Saved As Boolean
     Private maps As New ModelTextures 'simple list of textures in the model
     Private SelectedVertice As New VerticeList 'indexes of selected vertices/faces/objects
@@ -64,24 +52,12 @@ Partial Public Class Main
     Private ColoursVisible As Boolean
     Private PinPropertiesVisible As Boolean
     Private MoveUVVisible As Boolean
-    ''' <summary>
-    ''' Single keeps about seven significant digits, so many small moves added together here can
-    ''' drift slightly from the exact sum.
-    ''' </summary>
     Private MoveU As Single 'amount to move and amount already moved
     Private MoveV As Single
     Private RotateUVVisible As Boolean
-    ''' <summary>
-    ''' Being Integer, this holds whole amounts only, and a fractional rotation cannot be stored
-    ''' here.
-    ''' </summary>
     Private Angle As Integer 'amount to rotate, and already rotated. Angle can be negative to rotate anticlockwise
     Private RescaleUVVisible As Boolean
-    ''' <summary>
-    ''' Double defaults to 0, not 100, so this must be set before it is read as a percentage. For
-    ''' example, 150 gives a factor of 1.5 and 50 gives a factor of 0.5.
-    ''' </summary>
-    Private ScaleU As Double 'amount to rescale, and already rescaled. scale is % multiplier. 100 = 100% = no change
+    Private ScaleU As Double 'amount to rescale, and already rescaled. scale is a multiplier. 1 = 100% = no change
     Private ScaleV As Double
     Private bKeepProportions As Boolean 'keep proportions and adjust both scaleU and ScaleV
     Private bShowPreview As Boolean 'show texture preview radar
@@ -91,14 +67,7 @@ Partial Public Class Main
     ''' is built and restored do not overwrite the stored settings.
     ''' </summary>
     Private startup As Boolean = True 'True = the window is not restored yet
-    ''' <summary>
-    ''' Integer defaults to 0, which is none of the three modes, so this holds no valid mode until
-    ''' one is assigned.
-    ''' </summary>
-    Private SelectMode As Integer '1=vertice, 2=face, 3=object. if double-click, select all connected
-    ''' <summary>
-    ''' PointF defaults to (0, 0), so the pin sits at the origin until a click sets it.
-    ''' </summary>
+    Private SelectMode As Integer '0=vertice, 1=face, 2=object. if double-click, select all connected
     Private Pin As PointF 'first click sets a pin that the next click marks the end and transforms occur relative to that point
     Private UsePin As Boolean
     Private SetPin As Boolean
@@ -110,15 +79,8 @@ Partial Public Class Main
     Public Yrender As Integer 'Center ot the picture in the fpLevel(panel), the same that with Xrender
     Public render As Graphics 'calculate the centers of our fpLevel (panel)
     Public Spt As Point
-    ''' <summary>
-    ''' This Public flag pairs with the Private rectangle on the next line. Code outside the class
-    ''' can switch rectangle selection on or off but cannot read its bounds.
-    ''' </summary>
     Public Srect As Boolean 'determine if the rectangle selection is on or off
     Private Srectangle As Rectangle
-    ''' <summary>
-    ''' Prect pairs with the Private Prectangle in the same way as Srect and Srectangle.
-    ''' </summary>
     Public Prect As Boolean
     Private Prectangle As Rectangle
     Public W As Integer 'the length of the dotted rectangle
@@ -137,9 +99,6 @@ Partial Public Class Main
     Public TextureTransparency As Integer
     Private bDoNotShowRotate As Boolean 'Previous operation was a Rotate 90, so keep it vertical
     Private AngleStart As Integer
-    ''' <summary>
-    ''' Both fields are declared on one line and share the Integer type.
-    ''' </summary>
     Private mouseX, mouseY As Integer
     ''' <summary>
     ''' Declared Integer rather than Boolean despite the b prefix, because it holds three states.
@@ -149,9 +108,6 @@ Partial Public Class Main
     Private bSelectionRotated As Boolean 'Did user rotate the vertices?
     Private bSelectionRescaled As Boolean 'Did user rescale the vertices?
     Private ptClick As Point
-    ''' <summary>
-    ''' Both totals are Single and start at 0 by default.
-    ''' </summary>
     Private TotalMoveX, TotalMoveY As Single
     Private CtrlKeys As Integer
 End Class
