@@ -87,7 +87,7 @@ Public Class LinkProfile
         Return Links(GetComponentIndex(ComponentName))
     End Function
     Public Sub LoadFromIni(ByVal ini As IniReader, ByVal ComponentList() As String, ByVal ProfileNumber As Integer)
-        Dim CompName, ParentName As String
+        Dim ParentName As String
         Dim ComponentCount, i, dest As Integer
         Dim Found As Boolean
 
@@ -106,7 +106,6 @@ Public Class LinkProfile
         ' Parents are resolved in a second pass because a parent can come later in the list than
         ' its child.
         For i = 0 To ComponentCount - 1
-            CompName = Links(i).ComponentName
             ParentName = ini.ReadString("component" & CStr(i), "profile" & CStr(ProfileNumber) & "parent", "")
             If ParentName <> "" Then
 
@@ -131,13 +130,11 @@ Public Class LinkProfile
     End Sub
     Public Sub WriteIni(ByVal ini As IniReader, ByVal indexProfile As Integer)
         Dim i, ComponentCount As Integer
-        Dim CompName As String
         Dim tempx, tempy, tempz As Integer
         ini.Write("general", "profile" & CStr(indexProfile) & "name", ProfileName)
         ComponentCount = Links.Length
 
         For i = 0 To ComponentCount - 1
-            CompName = Links(i).ComponentName
             If Links(i).parent Is Nothing Then
                 ini.Write("component" & CStr(i), "profile" & CStr(indexProfile) & "parent", "")
             Else
